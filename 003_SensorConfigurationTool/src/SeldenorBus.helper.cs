@@ -327,6 +327,11 @@ namespace SensorConfigurationTool
                 msg.Append(CalculateChecksum(_RXbinaryCommand).ToString("x2"));
                 return msg.ToString();
             }
+            set
+            {
+                // Takes a received frame written as hex text, two characters a byte.
+                _RXbinaryCommand = Enumerable.Range(0, value.Length / 2).Select(i => Convert.ToByte(value.Substring(i * 2, 2), 16)).ToList();
+            }
         }
 
         public List<byte> RXMessageBin
