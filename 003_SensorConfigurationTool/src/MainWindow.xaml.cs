@@ -23,7 +23,6 @@ using System.IO;
 using IntelHex;
 using System.Net.NetworkInformation;
 using SensorConfigurationTool.ViewModels;
-using Hardware;
 using System.Configuration;
 
 namespace SensorConfigurationTool
@@ -157,7 +156,7 @@ namespace SensorConfigurationTool
 
             // Three packets set the progress bar scale for the signature exchange. partNum stays 0
             // when the lock is refused or the read fails, so 0 also stands for "not read".
-            if (BaseVM.LockComms("Read Signature.", refList: Packets)) 
+            if (BaseVM.LockComms("Read Signature.", progBarTicks: Packets)) 
             {
                 bool success = await Task.Run(() =>
                 {
@@ -194,7 +193,7 @@ namespace SensorConfigurationTool
 
             // When the lock is refused, the method returns the empty string that also signals a
             // failed read.
-            if (BaseVM.LockComms("Read EEPROM file and version number.", refList: Packets))
+            if (BaseVM.LockComms("Read EEPROM file and version number.", progBarTicks: Packets))
             {
                 bool success = await Task.Run(() =>
                 {
@@ -229,7 +228,7 @@ namespace SensorConfigurationTool
             // can be sized in the LockComms call.
             int numPackets = BaseVM._mainDevice.GetNumPacketsReadEEPROM();
 
-            if (BaseVM.LockComms("Read EEPROM file from device.", refList: numPackets))
+            if (BaseVM.LockComms("Read EEPROM file from device.", progBarTicks: numPackets))
             {
                 // The lock is taken before the file name is checked. When the name still equals
                 // the Uninitialized placeholder, this branch is skipped, no UnlockComms call is
@@ -360,7 +359,7 @@ namespace SensorConfigurationTool
                     // DivideByZeroException, which the outer catch logs.
                     int progressScale = BaseVM._mainDevice.GetNumPacketsWriteEEPROMFileSize(sendList.Count)/BaseVM._mainDevice.CurrentBootloader.Blocksize * 2;
 
-                    if (BaseVM.LockComms("Write EEPROM file to device.", refList: progressScale))
+                    if (BaseVM.LockComms("Write EEPROM file to device.", progBarTicks: progressScale))
                     {
                         try
                         {
@@ -408,7 +407,7 @@ namespace SensorConfigurationTool
             // three for the signature and EEPROM version reads.
             const int Packets = 2; // used for progress bar
 
-            if (BaseVM.LockComms("Read Hex version number.", refList: Packets))
+            if (BaseVM.LockComms("Read Hex version number.", progBarTicks: Packets))
             {
                 bool success = await Task.Run(() =>
                 {
@@ -441,7 +440,7 @@ namespace SensorConfigurationTool
 
             int numPackets = BaseVM._mainDevice.GetNumPacketsReadHex();
 
-            if (BaseVM.LockComms("Read Hex file from device.", refList: numPackets))
+            if (BaseVM.LockComms("Read Hex file from device.", progBarTicks: numPackets))
             {
                 // As in the EEPROM read, the lock is already held when the placeholder name is
                 // rejected, and nothing unlocks it on this path.
@@ -553,7 +552,7 @@ namespace SensorConfigurationTool
                     // first truncates the quotient before it is doubled.
                     int progressScale = BaseVM._mainDevice.GetNumPacketsWriteHexFileSize(sendList.Count)/BaseVM._mainDevice.CurrentBootloader.Blocksize * 2;
 
-                    if (BaseVM.LockComms("Write Hex file to device.", refList: progressScale))
+                    if (BaseVM.LockComms("Write Hex file to device.", progBarTicks: progressScale))
                     {
                         try
                         {

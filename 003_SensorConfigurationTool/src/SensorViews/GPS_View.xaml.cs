@@ -2,13 +2,8 @@ using System.Diagnostics.Contracts;
 using System.Windows;
 using System.Windows.Controls;
 using DevExpress.Xpf.Charts;
-using drabenex.SensorProfiles;
-using SensorConfigurationTool.Helpers;
-using SensorConfigurationTool.SensorConfigClasses;
-using SensorConfigurationTool.Service;
 using DevExpress.Xpf.Map;
 using System.Windows.Threading;
-using System.ComponentModel.DataAnnotations;
 
 namespace SensorConfigurationTool.SensorViews
 {

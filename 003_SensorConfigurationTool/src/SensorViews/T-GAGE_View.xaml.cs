@@ -1,4 +1,3 @@
-using SensorConfigurationTool.Service;
 using System.Windows.Controls;
 
 namespace SensorConfigurationTool.SensorViews

@@ -1,10 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using DevExpress.Xpf.Charts;
-using drabenex.SensorProfiles;
-using SensorConfigurationTool.Helpers;
-using SensorConfigurationTool.SensorConfigClasses;
-using SensorConfigurationTool.Service;
 using System.Diagnostics.Contracts;
 
 namespace SensorConfigurationTool.SensorViews

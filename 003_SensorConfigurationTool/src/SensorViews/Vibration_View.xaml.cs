@@ -1,9 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using DevExpress.Xpf.Charts;
-using drabenex.SensorProfiles;
-using SensorConfigurationTool.Helpers;
-using SensorConfigurationTool.Service;
 
 namespace SensorConfigurationTool.SensorViews
 {

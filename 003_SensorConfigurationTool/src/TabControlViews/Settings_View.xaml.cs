@@ -2,8 +2,6 @@ using System.Windows.Controls;
 using System.Windows;
 using FontAwesome.WPF;
 
-using Banner.BootLoaderLibrary;
-using BootLoader = Banner.BootLoaderLibrary.Core;
 
 
 namespace SensorConfigurationTool.TabControlViews

@@ -567,24 +567,24 @@ namespace SensorConfigurationTool.ViewModels
                 switch (value)
                 {
                     case "Temp & Humidity Sensor":
-                        _mainDevice.DeviceType = BaseVM.DeviceType.TempHumidity;
+                        _mainDevice.DeviceType = SensorConfigurationTool.DeviceType.TempHumidity;
                         break;
                     case "Vibration Sensor":
-                        _mainDevice.DeviceType = BaseVM.DeviceType.Vibration;
+                        _mainDevice.DeviceType = SensorConfigurationTool.DeviceType.Vibration;
                         break;
                     case "GPS Sensor":
-                        _mainDevice.DeviceType = DeviceType.GPS;
+                        _mainDevice.DeviceType = SensorConfigurationTool.DeviceType.GPS;
                         break;
                     case "Ultrasonic Sensor":
-                        _mainDevice.DeviceType = BaseVM.DeviceType.Ultrasonic;
+                        _mainDevice.DeviceType = SensorConfigurationTool.DeviceType.Ultrasonic;
                         break;
                     case "T-GAGE Sensor":
-                        _mainDevice.DeviceType = BaseVM.DeviceType.TGAGE;
+                        _mainDevice.DeviceType = SensorConfigurationTool.DeviceType.TGAGE;
                         break;
                     // Any unmatched string, "Please Select" included, clears the type to None, and
                     // ShowTabs then hides the device tabs.
                     default:
-                        _mainDevice.DeviceType = BaseVM.DeviceType.None;
+                        _mainDevice.DeviceType = SensorConfigurationTool.DeviceType.None;
                         break;
                 }
                 ShowTabs();
@@ -963,7 +963,7 @@ namespace SensorConfigurationTool.ViewModels
             ModbusSettingsVisible = Visibility.Collapsed;
             // None sends the user back to sensor selection. TabSelectSensorSelected is only ever
             // set true here, never false.
-            if (_mainDevice.DeviceType == DeviceType.None)
+            if (_mainDevice.DeviceType == SensorConfigurationTool.DeviceType.None)
             {
                 TabSelectSensorSelected = true;
                 TabSensorVisible = Visibility.Collapsed;
@@ -971,7 +971,7 @@ namespace SensorConfigurationTool.ViewModels
                 TabRegViewVisible = Visibility.Collapsed;
                 ShowAdvancedOptionsBox = false;
             }
-            else if (_mainDevice.DeviceType == DeviceType.TGAGE)
+            else if (_mainDevice.DeviceType == SensorConfigurationTool.DeviceType.TGAGE)
             {
                 // A T-GAGE gets the Modbus settings panel instead of BannerBus, and has no
                 // register view, no reprogram tab and no advanced options box.

@@ -7,8 +7,6 @@ using System.Windows;
 using System.Windows.Input;
 using System.Windows.Threading;
 using DevExpress.Xpf.Map;
-using DevExpress.Xpf.Map.Native;
-using AppLib;
 using SharpRaven.Data;
 
 namespace SensorConfigurationTool.ViewModels

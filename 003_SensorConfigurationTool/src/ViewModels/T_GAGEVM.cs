@@ -6,7 +6,6 @@ using System.Runtime.CompilerServices;
 using System.Windows;
 using System.Windows.Threading;
 using DevExpress.Xpf.Charts;
-using SensorConfigurationTool.BanBusDisplays;
 using System.Windows.Input;
 using System.Collections.Concurrent;
 using SensorConfigurationTool.Properties;

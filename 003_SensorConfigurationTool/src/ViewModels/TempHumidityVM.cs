@@ -13,7 +13,6 @@ using System.Windows;
 using System.Windows.Input;
 using System.Windows.Threading;
 using System.IO.Ports;
-using Banner.BootLoaderLibrary;
 using SensorConfigurationTool.Properties;
 #endregion
 

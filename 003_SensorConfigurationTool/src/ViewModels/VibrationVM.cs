@@ -1,4 +1,3 @@
-using BaseLib;
 using DevExpress.Xpf.Charts;
 using SharpRaven.Data;
 using System;
@@ -753,7 +752,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             // The range is held as int, so fractional values are truncated.
                             // Example: 1.75 widens the max only to 1. Because min and max start at
                             // 0, the axis range always includes zero.
@@ -768,7 +767,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataTwo.Add(new SeriesPoint(DataPoints2.Last().DateTime, DataPoints2.Last().Value));
                         foreach (var item in ChartDataTwo)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataTwoMin)
                                 dataTwoMin = (int)valueInt;
                             else if (valueInt > dataTwoMax)
@@ -789,7 +788,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataOneMin)
                                 dataOneMin = (int)valueInt;
                             else if (valueInt > dataOneMax)
@@ -801,7 +800,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataTwo.Add(new SeriesPoint(DataPoints2.Last().DateTime, DataPoints2.Last().Value));
                         foreach (var item in ChartDataTwo)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataTwoMin)
                                 dataTwoMin = (int)valueInt;
                             else if (valueInt > dataTwoMax)
@@ -820,7 +819,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataOneMin)
                                 dataOneMin = (int)valueInt;
                             else if (valueInt > dataOneMax)
@@ -832,7 +831,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataTwo.Add(new SeriesPoint(DataPoints2.Last().DateTime, DataPoints2.Last().Value));
                         foreach (var item in ChartDataTwo)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataTwoMin)
                                 dataTwoMin = (int)valueInt;
                             else if (valueInt > dataTwoMax)
@@ -851,7 +850,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataOneMin)
                                 dataOneMin = (int)valueInt;
                             else if (valueInt > dataOneMax)
@@ -868,7 +867,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataOneMin)
                                 dataOneMin = (int)valueInt;
                             else if (valueInt > dataOneMax)
@@ -883,7 +882,7 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value1;
+                            var valueInt = item.Value;
                             if (valueInt < dataOneMin)
                                 dataOneMin = (int)valueInt;
                             else if (valueInt > dataOneMax)

@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace SensorConfigurationTool
+{
+    public partial class App : Application
+    {
+    }
+}
