@@ -228,11 +228,10 @@ namespace SensorConfigurationTool
             // can be sized in the LockComms call.
             int numPackets = BaseVM._mainDevice.GetNumPacketsReadEEPROM();
 
-            if (BaseVM.LockComms("Read EEPROM file from device.", progBarTicks: numPackets))
+            if (EEPROMFileFromDeviceName != Uninitialized && BaseVM.LockComms("Read EEPROM file from device.", progBarTicks: numPackets))
             {
-                // The lock is taken before the file name is checked. When the name still equals
-                // the Uninitialized placeholder, this branch is skipped, no UnlockComms call is
-                // made, and false is returned.
+                // The file name is checked before the lock is taken, so the Uninitialized
+                // placeholder takes no lock and false is returned.
                 if (EEPROMFileFromDeviceName != Uninitialized)
                 {
                     try
@@ -300,8 +299,8 @@ namespace SensorConfigurationTool
                 {
                     IntelHex16 savefile = new IntelHex16();
 
-                    // When parsing returns false, no UnlockComms call follows, unlike the
-                    // hex-from-file path, which unlocks on a parse failure.
+                    // When parsing returns false, the comms are unlocked with a failure, as on
+                    // the hex-from-file path.
                     if (savefile.ParseIntelHexStream(ref filePath, BaseVM._mainDevice.CurrentBootloader.Blocksize, Convert.ToUInt32(BaseVM._mainDevice.CurrentBootloader.MinEEPAddress), Convert.ToUInt32(BaseVM._mainDevice.CurrentBootloader.MaxEEPAddress)))
                     {
                         bool success = await Task.Run(() =>
@@ -319,6 +318,10 @@ namespace SensorConfigurationTool
                         {
                             BaseVM.UnlockComms("Read EEPROM file and version number failure.", BaseVM.DisplayStatus.Error, true);
                         }
+                    }
+                    else
+                    {
+                        BaseVM.UnlockComms("Read EEPROM file and version number failure.", BaseVM.DisplayStatus.Error, true);
                     }
                 }
                 catch (Exception ex)
@@ -347,8 +350,8 @@ namespace SensorConfigurationTool
 
                 // The file is parsed before LockComms is called, so a file that fails to parse
                 // returns false without ever locking or unlocking the status bar. An exception
-                // from parsing is caught by the outer handler, which still calls UnlockComms even
-                // though no lock was taken.
+                // from parsing is caught by the outer handler, which shows the failure without
+                // unlocking, since no lock was taken.
                 if (savefile.ParseIntelHexStream(ref filePath, BaseVM._mainDevice.CurrentBootloader.Blocksize, Convert.ToUInt32(BaseVM._mainDevice.CurrentBootloader.MinEEPAddress), Convert.ToUInt32(BaseVM._mainDevice.CurrentBootloader.MaxEEPAddress)) == true)
                 {
                     List<byte> sendList = new List<byte>(savefile.ByteArray);
@@ -388,7 +391,7 @@ namespace SensorConfigurationTool
             catch (Exception ex)
             {
                 BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message.ToString());
-                BaseVM.UnlockComms("Write EEPROM file to device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
+                BaseVM.AddToAppWatcher("Write EEPROM file to device failure. See Logs.", BaseVM.DisplayStatus.Error);
             }
 
             return status;
@@ -440,10 +443,9 @@ namespace SensorConfigurationTool
 
             int numPackets = BaseVM._mainDevice.GetNumPacketsReadHex();
 
-            if (BaseVM.LockComms("Read Hex file from device.", progBarTicks: numPackets))
+            if (HexFileFromDeviceName != Uninitialized && BaseVM.LockComms("Read Hex file from device.", progBarTicks: numPackets))
             {
-                // As in the EEPROM read, the lock is already held when the placeholder name is
-                // rejected, and nothing unlocks it on this path.
+                // As in the EEPROM read, the placeholder name takes no lock.
                 if (HexFileFromDeviceName != Uninitialized)
                 {
                     try
@@ -624,6 +626,37 @@ namespace SensorConfigurationTool
 
             // Initializes the underlying data and event callbacks for the register viewer.
             RegisterViewPageInit();
+        }
+
+        /// <summary>
+        /// Opens the comms window; after Connect or Force the device takes the settings chosen and
+        /// the connected sensor's type is selected.
+        /// </summary>
+        private async void btnConnect_Click(object sender, RoutedEventArgs e)
+        {
+            ConfigureCommsWindow commsWindow = new ConfigureCommsWindow { Owner = this, FindAllSensors = BaseVM.FindAllSensorsWrapper };
+            if (commsWindow.ShowDialog() == true)
+            {
+                await BaseVM.Connect(commsWindow.CommPort, commsWindow.BaudRate, commsWindow.Parity, commsWindow.SingleWire);
+            }
+            tbConnStatusText.Text = BaseVM.MainDevice.Connected ? "Connected" : "Not connected";
+            tbConnPort.Text = BaseVM.MainDevice.Connected ? BaseVM.MainDevice.CommPort : "";
+        }
+
+        private void mnuTrafficWatcher_Click(object sender, RoutedEventArgs e)
+        {
+            BaseVM.AppWatcher.Show();
+            BaseVM.AppWatcher.Activate();
+        }
+
+        private void mnuExit_Click(object sender, RoutedEventArgs e)
+        {
+            Application.Current.Shutdown();
+        }
+
+        private void UpdateVerButton_Click(object sender, RoutedEventArgs e)
+        {
+            System.Diagnostics.Process.Start(BaseVM.AppUpdatePath);
         }
     }
 }

@@ -187,6 +187,7 @@ namespace SensorConfigurationTool.ViewModels
 
         private static DispatcherTimer _progBarUpdateTimer;
         protected static TransactionWatcher _appWatcher;
+        public static TransactionWatcher AppWatcher { get { return _appWatcher; } }
 
         /// <summary>
         /// Zero is stored as 10 so the bar never has a zero maximum. The value passed, not the
@@ -412,7 +413,7 @@ namespace SensorConfigurationTool.ViewModels
         }
 
         private static string _userResourcePath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + @"\" + Properties.Resources.CompanyName + @"\" + Properties.Resources.ProductName;
-        private static string AppUpdatePath = "http://www.vendor.example/software";
+        public static string AppUpdatePath = "http://www.vendor.example/software";
         #endregion Properties
 
         #region TabVisibilityProperties
@@ -653,6 +654,9 @@ namespace SensorConfigurationTool.ViewModels
             TabRegViewVisible = Visibility.Collapsed;
             UsingComms = false;
             SlaveID = 1;
+            // Indexes of the device's baud rate and parity settings.
+            BaudRateOptions = new List<int> { 9600, 19200, 38400 };
+            ParityOptions = new List<Parity> { Parity.None, Parity.Odd, Parity.Even };
             _statusTextUpdateTimer = new DispatcherTimer();
             _statusTextUpdateTimer.IsEnabled = false;
             TimeSpan span = new TimeSpan();
@@ -776,12 +780,31 @@ namespace SensorConfigurationTool.ViewModels
 
 
         /// <summary>
+        /// Connects to the device at the given serial settings: the device takes them and counts as
+        /// connected, its slave ID is read when it answers one, and its model number selects the
+        /// sensor type.
+        /// </summary>
+        public static async Task Connect(string port, int baudRate, Parity parity, bool singleWire)
+        {
+            _mainDevice.Connected = true;
+            await SetCommsManual(new Tuple<string, int, int, bool>(port, baudRate, (int)parity, singleWire));
+            _mainDevice.TimeOut = CommsTimeout;
+            _mainDevice.Retries = CommsRetry;
+            int slaveID = await GetSlaveID();
+            if (slaveID > 0)
+                SlaveID = slaveID;
+            int modelNum = await GetModel();
+            if (_deviceNamesByModelNum.ContainsKey(modelNum))
+                SensorModel = _deviceNamesByModelNum[modelNum];
+        }
+
+        /// <summary>
         /// Scans every com port for connected devices and returns the settings each device was found at,
         /// together with the device name looked up from its model number.
         /// A quick scan only tries 19200 baud with no parity; otherwise all baud, parity and single wire combinations are tried.
         /// </summary>
         /// <param name="quickScan">Only try the most common settings</param>
-        protected static List<CommItem> FindAllSensorsWrapper(bool quickScan)
+        public static List<CommItem> FindAllSensorsWrapper(bool quickScan)
         {
             // Runs synchronously on the calling thread and changes the device's port settings as
             // it goes. Afterwards the device holds the settings of the last probe, not those of
@@ -835,9 +858,9 @@ namespace SensorConfigurationTool.ViewModels
                                             commList.Add(new CommItem(port, tryBaud, tryParity, trySwConst, "T-GAGE"));
                                         else
                                         {
-                                            var readModel = _mainDevice.Modbus_ReadRegisters(SlaveID, 4103, 2); //read the model number
+                                            var readModel = _mainDevice.Modbus_ReadRegisters(ID, 4103, 2); //read the model number
 
-                                            if (readModel.Count > 0) //if read was successful
+                                            if (readModel.Count > 1) //if read was successful
                                             {
                                                 Int32 modelNum = 0;
                                                 // The high word comes first, as in ConnectBypass.
@@ -906,7 +929,7 @@ namespace SensorConfigurationTool.ViewModels
                                             {
                                                 var readModel = _mainDevice.Modbus_ReadRegisters(SlaveID, 4103, 2); //read the model number
 
-                                                if (readModel.Count > 0) //if read was successful
+                                                if (readModel.Count > 1) //if read was successful
                                                 {
                                                     Int32 modelNum = 0;
                                                     modelNum = Convert.ToInt32((readModel[0] << 16) | readModel[1]); //combine the 32 bit portion into a 32 bit.

@@ -504,11 +504,9 @@ namespace SensorConfigurationTool.ViewModels
                 }
                 else
                 {
-                    // This path already calls UnlockComms, and the final status below calls it
-                    // again.
+                    // The final status below unlocks the comms.
                     _appWatcher.TransactionBuffer.Add($"Device Info read: Failed to read Model Info.");
                     isError = true;
-                    UnlockComms($"Device Info read failed.", DisplayStatus.Error, true);
                 }
 
                 // This second block is read even when the model block failed. The firmware fields
