@@ -1,3 +1,4 @@
+using SensorConfigurationTool.ViewModels;
 using System.Windows.Controls;
 
 namespace SensorConfigurationTool.SensorViews
@@ -12,6 +13,7 @@ namespace SensorConfigurationTool.SensorViews
             // Creates the named controls from the XAML, so nothing may touch them before this
             // call.
             InitializeComponent();
+            Loaded += (sender, e) => ((T_GAGEVM)DataContext).TempViewLoadedCommand.Execute(TempChartLegend);
         }
     }
 }

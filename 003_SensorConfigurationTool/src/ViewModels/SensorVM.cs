@@ -16,6 +16,11 @@ namespace SensorConfigurationTool.ViewModels
         public DateTime DateTime { get; set; }
         public double Value { get; set; }
 
+        public override string ToString()
+        {
+            return DateTime.ToLongTimeString() + "   " + Value.ToString("0.###");
+        }
+
         public static implicit operator DataPoint(KeyValuePair<DateTime, double> point)
         {
             return new DataPoint { DateTime = point.Key, Value = point.Value };

@@ -4,6 +4,7 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Windows;
+using System.Threading.Tasks;
 using System.Windows.Threading;
 using DevExpress.Xpf.Charts;
 using System.Windows.Input;
@@ -877,6 +878,35 @@ namespace SensorConfigurationTool.ViewModels
         private List<ushort> ReadInputRegistersForProgram()
         {
             return ReadRemoteRegisters(2, 8);
+        }
+
+        /// <summary>
+        /// One read of the realtime registers: [0] is the temperature and [1] the ambient
+        /// temperature, each a signed value in twentieths of a degree Celsius. The points are added
+        /// to the series and the chart data is rebuilt for the graph type shown.
+        /// </summary>
+        protected override async void ReadLogic()
+        {
+            ReadSpinnerVisibility = Visibility.Visible;
+
+            List<ushort> registers = await Task.Run(() => ReadRealtimeData());
+
+            if (registers.Count >= 3)
+            {
+                TemperatureC = (short)registers[0] / 20.0;
+                TemperatureF = TemperatureC * 1.8 + 32;
+                AmbientTemperatureC = (short)registers[1] / 20.0;
+                AmbientTemperatureF = AmbientTemperatureC * 1.8 + 32;
+
+                DateTime readTime = DateTime.Now;
+                CelsiusData.Add(new SeriesPoint(readTime, TemperatureC));
+                FahrenheitData.Add(new SeriesPoint(readTime, TemperatureF));
+                AmbientCelsiusData.Add(new SeriesPoint(readTime, AmbientTemperatureC));
+                AmbientFahrenheitData.Add(new SeriesPoint(readTime, AmbientTemperatureF));
+                GraphTypeChanged();
+            }
+
+            ReadSpinnerVisibility = Visibility.Hidden;
         }
 
         /// <summary>

@@ -269,7 +269,7 @@ namespace SensorConfigurationTool.ViewModels
         {
             ReadSpinnerVisibility = Visibility.Visible;
 
-            var inputRegisters = await Task.Run(() => ReadRemoteRegisters(1, 3));
+            var inputRegisters = await Task.Run(() => ReadRemoteRegisters(1, 4));
 
 
             if (inputRegisters != null && inputRegisters.Count >= 4)
@@ -533,6 +533,7 @@ namespace SensorConfigurationTool.ViewModels
                         }
 
                         TemperatureCalList = new ObservableCollection<TempHumCalItem>();
+                        NotifyPropertyChanged("TemperatureCalList");
 
                         if (TempCalDegreeType == 0)
                         {
@@ -546,6 +547,7 @@ namespace SensorConfigurationTool.ViewModels
                         }
 
                         HumCalList = new ObservableCollection<TempHumCalItem>();
+                        NotifyPropertyChanged("HumCalList");
 
                         for (var i = 0; i < 8; i++)
                         {
@@ -671,7 +673,7 @@ namespace SensorConfigurationTool.ViewModels
 
                 var versionregisters = await Task.Run(() => ReadRemoteRegisters(4301, 10));
 
-                if (versionregisters != null && versionregisters.Count >= 2)
+                if (versionregisters != null && versionregisters.Count >= 10)
                 {
                     logFileLine.FiremwareVersion = Convert.ToInt32(((versionregisters[0] << 16) | versionregisters[1])).ToString() + " v" + versionregisters[2].ToString() + "." + versionregisters[3].ToString() + "." + versionregisters[4].ToString();
                     logFileLine.EepromVersion = Convert.ToInt32(((versionregisters[5] << 16) | versionregisters[6])).ToString() + " v" + versionregisters[7].ToString() + "." + versionregisters[8].ToString() + "." + versionregisters[9].ToString();

@@ -522,7 +522,7 @@ namespace SensorConfigurationTool.ViewModels
             List<ushort> receiveConfigList = await Task.Run(() => ReadRemoteRegisters(SensorConfig, 7));
             if (receiveConfigList != null)
             {
-                if (receiveConfigList.Count >= 1)
+                if (receiveConfigList.Count >= 7)
                 {
                     // The 16-bit value is split into bytes in machine order, and BitArray numbers
                     // the bits from the low bit of the first byte. On a little-endian host, bit 0
@@ -640,9 +640,9 @@ namespace SensorConfigurationTool.ViewModels
         }
 
         /// <summary>
-        /// One read of three register blocks, issued in parallel and awaited together, so one slow
-        /// block delays all updates until every block has returned. clickTime is taken before the
-        /// reads so every point from this read shares one timestamp, whichever block finishes last.
+        /// One read of three register blocks, issued one after another (each takes the comms lock)
+        /// and awaited together, so all updates wait until every block has returned. clickTime is
+        /// taken before the reads so every point from this read shares one timestamp.
         /// </summary>
         protected override async void ReadLogic()
         {
@@ -662,8 +662,8 @@ namespace SensorConfigurationTool.ViewModels
             const double AccelDivider = 100;
 
             var dataTask1 = Task.Run(() => ReadSerialRevAndTemp());
-            var dataTask = Task.Run(() => ReadSpectralData());
-            var dataTask2 = Task.Run(() => ReadOverallData());
+            var dataTask = dataTask1.ContinueWith(task => ReadSpectralData());
+            var dataTask2 = dataTask.ContinueWith(task => ReadOverallData());
 
             // The blocks below must stay in this order. The mm/s values are computed from
             // RmsVelocity and PeakVelocity, which the spectral block sets first. The overall block
@@ -673,7 +673,7 @@ namespace SensorConfigurationTool.ViewModels
 
             List<ushort> receiveSerialRevAndTemp = dataTask1.Result;
 
-            if (receiveSerialRevAndTemp != null)
+            if (receiveSerialRevAndTemp != null && receiveSerialRevAndTemp.Count >= 2)
             {
                 // The register arrives as an unsigned 16-bit value and is reinterpreted as signed,
                 // so below-zero readings stay negative. Example: 65436 becomes -100, which is
@@ -690,7 +690,7 @@ namespace SensorConfigurationTool.ViewModels
 
             List<ushort> receiveSpectralData = dataTask.Result;
 
-            if (receiveSpectralData != null)
+            if (receiveSpectralData != null && receiveSpectralData.Count >= 10)
             {
                 // Each raw value is an integer scaled by 100. Example: 125 becomes 1.25 in/s.
                 PeakFrequency = receiveSpectralData[0] / VelocityDivider;
@@ -704,7 +704,7 @@ namespace SensorConfigurationTool.ViewModels
             }
 
             List<ushort> receiveLoResData = dataTask2.Result;
-            if (receiveLoResData != null)
+            if (receiveLoResData != null && receiveLoResData.Count >= 10)
             {
                 PeakAcceleration = receiveLoResData[1] / AccelDivider;
                 RmsAcceleration = receiveLoResData[0] / AccelDivider;
@@ -742,6 +742,10 @@ namespace SensorConfigurationTool.ViewModels
                         break;
                 }
             }
+
+            // Nothing to chart when every block failed.
+            if (DataPoints1.Count == 0)
+                return;
 
             //Update Charts
             switch ((VibGraphTypesEnum)GraphTypeSelectedIndex)
