@@ -684,8 +684,11 @@ namespace SensorConfigurationTool.ViewModels
                 TemperatureC = (tempShortValue / 100d);
                 TemperatureF = ((TemperatureC * 1.8) + 32);
 
-                // This runs in every graph mode, and the value charted is always Fahrenheit.
-                UpdateChartData(TemperatureF, clickTime);
+                // Charted only in the temperature modes, in the unit of the mode.
+                if ((VibGraphTypesEnum)GraphTypeSelectedIndex == VibGraphTypesEnum.TempC)
+                    UpdateChartData(TemperatureC, clickTime);
+                else if ((VibGraphTypesEnum)GraphTypeSelectedIndex == VibGraphTypesEnum.TempF)
+                    UpdateChartData(TemperatureF, clickTime);
             }
 
             List<ushort> receiveSpectralData = dataTask.Result;
@@ -698,9 +701,9 @@ namespace SensorConfigurationTool.ViewModels
                 PeakVelocity = receiveSpectralData[2] / VelocityDivider;
                 DataOneLabel = RmsVelocity.ToString("F2");
                 DataTwoLabel = PeakVelocity.ToString("F2");
-                // The spectral values are always charted here in inches per second, even when the
-                // graph type is something else.
-                UpdateChartData(RmsVelocity, PeakVelocity, clickTime);
+                // Charted here only in the inches per second mode.
+                if ((VibGraphTypesEnum)GraphTypeSelectedIndex == VibGraphTypesEnum.VelInInches)
+                    UpdateChartData(RmsVelocity, PeakVelocity, clickTime);
             }
 
             List<ushort> receiveLoResData = dataTask2.Result;
