@@ -350,9 +350,9 @@ namespace Banner.Comm
             return memory;
         }
 
-        private bool WriteMemory(bool autoboot, BootCommand command, int minAddress, List<byte> memory)
+        private bool WriteMemory(bool autoboot, BootCommand command, int minAddress, int size, List<byte> memory)
         {
-            if (!BannerBus_ReadSignatureWithRestart(out _, autoboot))
+            if (memory.Count > size || !BannerBus_ReadSignatureWithRestart(out _, autoboot))
                 return false;
             int blocksize = CurrentBootloader.Blocksize;
             for (int block = 0; block * blocksize < memory.Count; block++)
@@ -424,15 +424,18 @@ namespace Banner.Comm
             return eeprom != null;
         }
 
-        /// <summary>Writes the image to the firmware memory from MinFWAddress, block by block.</summary>
+        /// <summary>
+        /// Writes the image to the firmware memory from MinFWAddress, block by block; an image
+        /// larger than FirmwareSize is refused before anything is sent.
+        /// </summary>
         public bool BannerBus_WriteHex(List<byte> hex, bool autoboot)
         {
-            return WriteMemory(autoboot, BootCommand.WriteFirmware, CurrentBootloader.MinFWAddress, hex);
+            return WriteMemory(autoboot, BootCommand.WriteFirmware, CurrentBootloader.MinFWAddress, CurrentBootloader.FirmwareSize, hex);
         }
 
         public bool BannerBus_WriteEEPROM(List<byte> eeprom, bool autoboot)
         {
-            return WriteMemory(autoboot, BootCommand.WriteEEPROM, CurrentBootloader.MinEEPAddress, eeprom);
+            return WriteMemory(autoboot, BootCommand.WriteEEPROM, CurrentBootloader.MinEEPAddress, CurrentBootloader.EEPSize, eeprom);
         }
 
         /// <summary>The number and version in a firmware image that starts at MinFWAddress.</summary>
@@ -459,14 +462,19 @@ namespace Banner.Comm
             return CurrentBootloader.EEPSize / CurrentBootloader.Blocksize;
         }
 
+        /// <summary>
+        /// Half the byte count: the caller divides it by Blocksize and doubles it, which gives the
+        /// blocks written, one operation each, for an image padded to whole pairs of blocks as
+        /// ParseIntelHexStream gives it.
+        /// </summary>
         public int GetNumPacketsWriteHexFileSize(int bytes)
         {
-            return (bytes + CurrentBootloader.Blocksize - 1) / CurrentBootloader.Blocksize;
+            return bytes / 2;
         }
 
         public int GetNumPacketsWriteEEPROMFileSize(int bytes)
         {
-            return (bytes + CurrentBootloader.Blocksize - 1) / CurrentBootloader.Blocksize;
+            return bytes / 2;
         }
 
         #endregion

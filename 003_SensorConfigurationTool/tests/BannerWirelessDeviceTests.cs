@@ -21,7 +21,7 @@ namespace Banner.Comm.Tests
         public StandInFixture()
         {
             _port = Line.OpenSensorEnd();
-            _serving = Task.Run(() => Sensor.Serve(_port, _stop.Token));
+            _serving = Task.Factory.StartNew(() => Sensor.Serve(_port, _stop.Token), TaskCreationOptions.LongRunning);
         }
 
         public void Dispose()
@@ -148,7 +148,7 @@ namespace Banner.Comm.Tests
             byte[] image = Image(bl.FirmwareSize, bl.HexVersionBlock * bl.Blocksize + bl.HexVersionIndex, "140513a v1.2.3");
 
             Assert.True(_device.BannerBus_WriteHex(image.ToList(), true));
-            Assert.Equal(_device.GetNumPacketsWriteHexFileSize(image.Length), _device.NumberOfOperations);
+            Assert.Equal(_device.GetNumPacketsWriteHexFileSize(image.Length) / bl.Blocksize * 2, _device.NumberOfOperations);
             Assert.Equal(image, _sensor.Firmware);
 
             Assert.Equal(image, _device.BannerBus_ReadEntireHex(false));
@@ -180,7 +180,12 @@ namespace Banner.Comm.Tests
         [Fact]
         public void AnImageLargerThanTheMemoryIsRefused()
         {
-            Assert.False(_device.BannerBus_WriteEEPROM(new byte[_sensor.Eeprom.Length + 1].ToList(), false));
+            Assert.True(_device.BannerBus_ReadEntireEEPROM(out List<byte> before, false));
+
+            Assert.False(_device.BannerBus_WriteEEPROM(Enumerable.Repeat((byte)0x5A, _sensor.Eeprom.Length + 1).ToList(), false));
+
+            Assert.True(_device.BannerBus_ReadEntireEEPROM(out List<byte> after, false));
+            Assert.Equal(before, after);
         }
     }
 }

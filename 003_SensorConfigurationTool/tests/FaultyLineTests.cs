@@ -21,7 +21,7 @@ namespace Banner.Comm.Tests
             var device = new BannerWirelessDevice(40, null) { CommPort = line.DeviceEnd, TimeOut = 200, Retries = 3 };
             int requests = 0;
             using var stop = new CancellationTokenSource();
-            Task peer = Task.Run(() =>
+            Task peer = Task.Factory.StartNew(() =>
             {
                 var buffer = new byte[256];
                 port.ReadTimeout = 50;
@@ -38,7 +38,7 @@ namespace Banner.Comm.Tests
                     }
                     catch (System.TimeoutException) { }
                 }
-            });
+            }, TaskCreationOptions.LongRunning);
             result = call(device);
             stop.Cancel();
             peer.Wait();

@@ -615,10 +615,10 @@ namespace SensorConfigurationTool.ViewModels
 
                 if (TempCalDegreeType == 0)
                 {
-                    // Converted back to twentieths of a degree Celsius. The cast drops the
-                    // fraction, so 25.04 gives 500.
-                    TempHumCal.Add((ushort)(TemperatureCalList[0].Factory * 20));
-                    TempHumCal.Add((ushort)(TemperatureCalList[0].Desired * 20));
+                    // Converted back to twentieths of a degree Celsius and rounded to the nearest,
+                    // so 25.04 gives 501 and 0.35 (read from 7) gives 7 again.
+                    TempHumCal.Add((ushort)Math.Round(TemperatureCalList[0].Factory * 20));
+                    TempHumCal.Add((ushort)Math.Round(TemperatureCalList[0].Desired * 20));
 
                     logFileLine.FactoryTemp = TemperatureCalList[0].Factory.ToString()  + " °C";
                     logFileLine.DesiredTemp = TemperatureCalList[0].Desired.ToString()  + " °C";
@@ -627,19 +627,19 @@ namespace SensorConfigurationTool.ViewModels
                 {
                     // Fahrenheit is converted to Celsius first: 77 °F gives 25 °C, which then
                     // gives 500.
-                    TempHumCal.Add((ushort)(((TemperatureCalList[0].Factory - 32) / 1.8) * 20));
-                    TempHumCal.Add((ushort)(((TemperatureCalList[0].Desired - 32) / 1.8) * 20));
+                    TempHumCal.Add((ushort)Math.Round(((TemperatureCalList[0].Factory - 32) / 1.8) * 20));
+                    TempHumCal.Add((ushort)Math.Round(((TemperatureCalList[0].Desired - 32) / 1.8) * 20));
 
                     logFileLine.FactoryTemp = TemperatureCalList[0].Factory.ToString()  + " °F";
                     logFileLine.DesiredTemp = TemperatureCalList[0].Desired.ToString()  + " °F";
                 }
 
-                // Stored in hundredths of a percent, so 45.5 gives 4550. With eight points the
+                // Stored in hundredths of a percent, rounded, so 45.5 gives 4550. With eight points the
                 // list holds 1 + 2 + 16 = 19 values, the size of the block at 2001.
                 for (int i = 0; i < HumCalList.Count; i++)
                 {
-                    TempHumCal.Add((ushort)(HumCalList[i].Factory * 100));
-                    TempHumCal.Add((ushort)(HumCalList[i].Desired * 100));
+                    TempHumCal.Add((ushort)Math.Round(HumCalList[i].Factory * 100));
+                    TempHumCal.Add((ushort)Math.Round(HumCalList[i].Desired * 100));
                 }
 
                 // The log has fields for exactly eight humidity points, so HumCalList must hold
