@@ -228,10 +228,11 @@ namespace SensorConfigurationTool
             // can be sized in the LockComms call.
             int numPackets = BaseVM._mainDevice.GetNumPacketsReadEEPROM();
 
-            if (EEPROMFileFromDeviceName != Uninitialized && BaseVM.LockComms("Read EEPROM file from device.", progBarTicks: numPackets))
+            if (BaseVM.LockComms("Read EEPROM file from device.", progBarTicks: numPackets))
             {
-                // The file name is checked before the lock is taken, so the Uninitialized
-                // placeholder takes no lock and false is returned.
+                // The lock is taken before the file name is checked. When the name still equals
+                // the Uninitialized placeholder, this branch is skipped, no UnlockComms call is
+                // made, and false is returned.
                 if (EEPROMFileFromDeviceName != Uninitialized)
                 {
                     try
@@ -350,8 +351,8 @@ namespace SensorConfigurationTool
 
                 // The file is parsed before LockComms is called, so a file that fails to parse
                 // returns false without ever locking or unlocking the status bar. An exception
-                // from parsing is caught by the outer handler, which shows the failure without
-                // unlocking, since no lock was taken.
+                // from parsing is caught by the outer handler, which still calls UnlockComms even
+                // though no lock was taken.
                 if (savefile.ParseIntelHexStream(ref filePath, BaseVM._mainDevice.CurrentBootloader.Blocksize, Convert.ToUInt32(BaseVM._mainDevice.CurrentBootloader.MinEEPAddress), Convert.ToUInt32(BaseVM._mainDevice.CurrentBootloader.MaxEEPAddress)) == true)
                 {
                     List<byte> sendList = new List<byte>(savefile.ByteArray);
@@ -391,7 +392,7 @@ namespace SensorConfigurationTool
             catch (Exception ex)
             {
                 BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message.ToString());
-                BaseVM.AddToAppWatcher("Write EEPROM file to device failure. See Logs.", BaseVM.DisplayStatus.Error);
+                BaseVM.UnlockComms("Write EEPROM file to device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
             }
 
             return status;
@@ -443,9 +444,10 @@ namespace SensorConfigurationTool
 
             int numPackets = BaseVM._mainDevice.GetNumPacketsReadHex();
 
-            if (HexFileFromDeviceName != Uninitialized && BaseVM.LockComms("Read Hex file from device.", progBarTicks: numPackets))
+            if (BaseVM.LockComms("Read Hex file from device.", progBarTicks: numPackets))
             {
-                // As in the EEPROM read, the placeholder name takes no lock.
+                // As in the EEPROM read, the lock is already held when the placeholder name is
+                // rejected, and nothing unlocks it on this path.
                 if (HexFileFromDeviceName != Uninitialized)
                 {
                     try

@@ -860,7 +860,7 @@ namespace SensorConfigurationTool.ViewModels
                                         {
                                             var readModel = _mainDevice.Modbus_ReadRegisters(ID, 4103, 2); //read the model number
 
-                                            if (readModel.Count > 1) //if read was successful
+                                            if (readModel.Count > 0) //if read was successful
                                             {
                                                 Int32 modelNum = 0;
                                                 // The high word comes first, as in ConnectBypass.
@@ -929,7 +929,7 @@ namespace SensorConfigurationTool.ViewModels
                                             {
                                                 var readModel = _mainDevice.Modbus_ReadRegisters(SlaveID, 4103, 2); //read the model number
 
-                                                if (readModel.Count > 1) //if read was successful
+                                                if (readModel.Count > 0) //if read was successful
                                                 {
                                                     Int32 modelNum = 0;
                                                     modelNum = Convert.ToInt32((readModel[0] << 16) | readModel[1]); //combine the 32 bit portion into a 32 bit.

@@ -455,284 +455,279 @@ namespace SensorConfigurationTool.ViewModels
 
             ReadSpinnerVisibility = Visibility.Visible;
 
-            try
+            List<ushort> modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(101, 10); });
+            // Ten registers hold five two-register floats: lat, lon, altitude, time and date. If
+            // the read is short or fails, the previous values stay on screen.
+            if ((modReadRegs) != null && (modReadRegs.Count >= 10))
             {
-                List<ushort> modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(101, 10); });
-                // Ten registers hold five two-register floats: lat, lon, altitude, time and date. If
-                // the read is short or fails, the previous values stay on screen.
-                if ((modReadRegs) != null && (modReadRegs.Count >= 10))
+                // Combine the registers
+                float lat = twoShortsToAFloat(modReadRegs[1], modReadRegs[0]);
+                GPSLatText = lat.ToString();
+
+                float lon = twoShortsToAFloat(modReadRegs[3], modReadRegs[2]);
+                GPSLonText = lon.ToString();
+
+                float alt = twoShortsToAFloat(modReadRegs[5], modReadRegs[4]);
+                GPSAltitudeText = alt.ToString() + " m";
+
+                float time = twoShortsToAFloat(modReadRegs[7], modReadRegs[6]);
+                string timestr = time.ToString();
+                // Time is encoded as an hhmmss number, e.g. 123045 shows as "12:30:45". Any other
+                // length, such as a 5-digit time before 10:00, leaves the previous text in place.
+                if (timestr.Length == 6)
                 {
-                    // Combine the registers
-                    float lat = twoShortsToAFloat(modReadRegs[1], modReadRegs[0]);
-                    GPSLatText = lat.ToString();
+                    GPSTimeText = timestr.Substring(0, 2) + ":" + timestr.Substring(2, 2) + ":" + timestr.Substring(4, 2);
+                }
 
-                    float lon = twoShortsToAFloat(modReadRegs[3], modReadRegs[2]);
-                    GPSLonText = lon.ToString();
+                float date = twoShortsToAFloat(modReadRegs[9], modReadRegs[8]);
+                string datestr = date.ToString();
+                // The date is read as a six-digit number whose first two pairs are swapped for
+                // display, e.g. "150324" shows as "03/15/24". Any other length leaves the previous
+                // text.
+                if (datestr.Length == 6)
+                    GPSDateText = datestr.Substring(2, 2) + "/" + datestr.Substring(0, 2) + "/" + datestr.Substring(4,2);
 
-                    float alt = twoShortsToAFloat(modReadRegs[5], modReadRegs[4]);
-                    GPSAltitudeText = alt.ToString() + " m";
-
-                    float time = twoShortsToAFloat(modReadRegs[7], modReadRegs[6]);
-                    string timestr = time.ToString();
-                    // Time is encoded as an hhmmss number, e.g. 123045 shows as "12:30:45". Any other
-                    // length, such as a 5-digit time before 10:00, leaves the previous text in place.
-                    if (timestr.Length == 6)
+                // Update the map
+                if (mainMapRef != null)
+                {
+                    // Layer 0 is taken to be the base map. Layer 1, if present, holds the last
+                    // marker and is replaced, so at most two layers remain after each read.
+                    if (mainMapRef is DevExpress.Xpf.Map.MapControl)
                     {
-                        GPSTimeText = timestr.Substring(0, 2) + ":" + timestr.Substring(2, 2) + ":" + timestr.Substring(4, 2);
-                    }
-
-                    float date = twoShortsToAFloat(modReadRegs[9], modReadRegs[8]);
-                    string datestr = date.ToString();
-                    // The date is read as a six-digit number whose first two pairs are swapped for
-                    // display, e.g. "150324" shows as "03/15/24". Any other length leaves the previous
-                    // text.
-                    if (datestr.Length == 6)
-                        GPSDateText = datestr.Substring(2, 2) + "/" + datestr.Substring(0, 2) + "/" + datestr.Substring(4,2);
-
-                    // Update the map
-                    if (mainMapRef != null)
-                    {
-                        // Layer 0 is taken to be the base map. Layer 1, if present, holds the last
-                        // marker and is replaced, so at most two layers remain after each read.
-                        if (mainMapRef is DevExpress.Xpf.Map.MapControl)
+                        // Remove prior map items if there is more than 1 layer (base map)
+                        if ((mainMapRef as MapControl).Layers.Count > 1)
                         {
-                            // Remove prior map items if there is more than 1 layer (base map)
-                            if ((mainMapRef as MapControl).Layers.Count > 1)
-                            {
-                                (mainMapRef as MapControl).Layers.RemoveAt(1);
-                            }
-
-                            // Add a layer to the map
-                            VectorLayer layer = new VectorLayer();
-                            (mainMapRef as MapControl).Layers.Add(layer);
-
-                            // Create a marker and use the lat lon of the GPS module
-                            GpsMarker gpsMarker = new GpsMarker("", lat.ToString(), lon.ToString());
-                            // Only the location of this marker is used below, for the pushpin.
-                            gpsMarker.Location = new DevExpress.Xpf.Map.GeoPoint(lat, lon);
-
-                            // Add the marker to the map storage
-                            MapItemStorage storage = new MapItemStorage();
-                            storage.Items.Add(new MapPushpin() { Location = gpsMarker.Location });
-
-                            // Set the maps data source to the storage
-                            layer.Data = storage;
-
-                            // Center the map on the point as well
-                            MapCenter = new GeoPoint(lat, lon);
+                            (mainMapRef as MapControl).Layers.RemoveAt(1);
                         }
+
+                        // Add a layer to the map
+                        VectorLayer layer = new VectorLayer();
+                        (mainMapRef as MapControl).Layers.Add(layer);
+
+                        // Create a marker and use the lat lon of the GPS module
+                        GpsMarker gpsMarker = new GpsMarker("", lat.ToString(), lon.ToString());
+                        // Only the location of this marker is used below, for the pushpin.
+                        gpsMarker.Location = new DevExpress.Xpf.Map.GeoPoint(lat, lon);
+
+                        // Add the marker to the map storage
+                        MapItemStorage storage = new MapItemStorage();
+                        storage.Items.Add(new MapPushpin() { Location = gpsMarker.Location });
+
+                        // Set the maps data source to the storage
+                        layer.Data = storage;
+
+                        // Center the map on the point as well
+                        MapCenter = new GeoPoint(lat, lon);
                     }
+                }
                 
-                    // Set only after a successful position read.
-                    MapEnabled = true;
-                }
-
-                // Clear memory
-                if (modReadRegs != null)
-                    modReadRegs.Clear();
-
-                // Read GPS Status registers
-                modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2005, 4); });
-                // Fix codes: 1 shows "GPS", 2 shows "DGPS", and anything else, including 0, shows
-                // "Invalid".
-                if ((modReadRegs != null) && (modReadRegs.Count >= 4))
-                {
-                    // First short is reserved/unused
-
-                    // Second short - GPS Status
-                    if (modReadRegs[1] == 1) // GPS
-                        GPSFixText = "GPS";
-                    else if (modReadRegs[1] == 2) // DGPS
-                        GPSFixText = "DGPS";
-                    else // Invalid
-                        GPSFixText = "Invalid";
-
-                    // Third and fourth shorts - # of Sats
-                    Int32 sats = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
-                    // The count is the decimal digits of the two registers joined, e.g. 0 and 7 give
-                    // "07" → 7, and 1 and 2 give "12" → 12.
-                    GPSNumSatellitesText = sats.ToString();
-                }
-
-                // Clear memory
-                if (modReadRegs != null)
-                    modReadRegs.Clear();
-
-                // Read PDOP/HDOP/VDOP registers
-                modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2129, 6); });
-                // Three two-register floats in order: PDOP, HDOP, VDOP. Each pair is passed higher
-                // index first, as with the position values.
-                if ((modReadRegs != null) && (modReadRegs.Count >= 6))
-                {
-                    // First two shorts - PDOP
-                    float pdop = twoShortsToAFloat(modReadRegs[1], modReadRegs[0]);
-                    GPSPDOPText = pdop.ToString();
-
-                    // Second two shorts - HDOP
-                    float hdop = twoShortsToAFloat(modReadRegs[3], modReadRegs[2]);
-                    GPSHDOPText = hdop.ToString();
-
-                    // Third two shorts - VDOP
-                    float vdop = twoShortsToAFloat(modReadRegs[5], modReadRegs[4]);
-                    GPSVDOPText = vdop.ToString();
-                }
-
-                // The entry is added even when the reads above failed, so it repeats the last shown
-                // text. Which value is logged follows the graph type selected at this moment.
-                DateTime dt = DateTime.Now;
-                switch ((GPSGraphTypesEnum)GraphTypeSelectedIndex)
-                {
-                    case GPSGraphTypesEnum.LatLon:
-                        DataStrings.Add(new KeyValuePair<DateTime, string>(dt, GPSLatText + ", " + GPSLonText));
-                        break;
-                    case GPSGraphTypesEnum.Altitude:
-                        DataStrings.Add(new KeyValuePair<DateTime, string>(dt, GPSAltitudeText));
-                        break;
-                    case GPSGraphTypesEnum.NumSatellites:
-                        DataStrings.Add(new KeyValuePair<DateTime, string>(dt, GPSNumSatellitesText));
-                        break;
-                }
-
-                // Clear memory
-                if (modReadRegs != null)
-                    modReadRegs.Clear();
-
-                // Read WAAS Sat Unit 1 - Satellites 1-4
-                modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2307, 32); });
-                // Each satellite takes eight registers: PRN, elevation, azimuth and signal, two
-                // registers each. Each pair is joined as decimal digits like the satellite count.
-                // Registers 2307, 2407 and 2507 each hold four satellites, giving the twelve rows.
-                if ((modReadRegs != null) && (modReadRegs.Count >= 32))
-                {
-                    // Satellite 1  (index 0-7)
-                    SatelliteItem item = new SatelliteItem();
-                    item.Label = "Satellite 1";
-                    item.PRN = Convert.ToInt32(modReadRegs[0].ToString() + modReadRegs[1].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[4].ToString() + modReadRegs[5].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[6].ToString() + modReadRegs[7].ToString());
-                    // Assigning a new item, rather than setting properties on the old one, is what
-                    // refreshes the row in the view.
-                    SatelliteData[0] = item;
-
-                    // Satellite 2  (index 8-15)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 2";
-                    item.PRN = Convert.ToInt32(modReadRegs[8].ToString() + modReadRegs[9].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[10].ToString() + modReadRegs[11].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[12].ToString() + modReadRegs[13].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[14].ToString() + modReadRegs[15].ToString());
-                    SatelliteData[1] = item;
-
-                    // Satellite 3  (index 16-23)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 3";
-                    item.PRN = Convert.ToInt32(modReadRegs[16].ToString() + modReadRegs[17].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[18].ToString() + modReadRegs[19].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[20].ToString() + modReadRegs[21].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[22].ToString() + modReadRegs[23].ToString());
-                    SatelliteData[2] = item;
-
-                    // Satellite 4  (index 24-31)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 4";
-                    item.PRN = Convert.ToInt32(modReadRegs[24].ToString() + modReadRegs[25].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[26].ToString() + modReadRegs[27].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[28].ToString() + modReadRegs[29].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[30].ToString() + modReadRegs[31].ToString());
-                    SatelliteData[3] = item;
-                }
-
-                // Read WAAS Sat Unit 2 - Satellites 5-8
-                modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2407, 32); });
-                if ((modReadRegs != null) && (modReadRegs.Count >= 32))
-                {
-                    // Satellite 5  (index 0-7)
-                    SatelliteItem item = new SatelliteItem();
-                    item.Label = "Satellite 5";
-                    item.PRN = Convert.ToInt32(modReadRegs[0].ToString() + modReadRegs[1].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[4].ToString() + modReadRegs[5].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[6].ToString() + modReadRegs[7].ToString());
-                    SatelliteData[4] = item;
-
-                    // Satellite 6  (index 8-15)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 6";
-                    item.PRN = Convert.ToInt32(modReadRegs[8].ToString() + modReadRegs[9].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[10].ToString() + modReadRegs[11].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[12].ToString() + modReadRegs[13].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[14].ToString() + modReadRegs[15].ToString());
-                    SatelliteData[5] = item;
-
-                    // Satellite 7  (index 16-23)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 7";
-                    item.PRN = Convert.ToInt32(modReadRegs[16].ToString() + modReadRegs[17].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[18].ToString() + modReadRegs[19].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[20].ToString() + modReadRegs[21].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[22].ToString() + modReadRegs[23].ToString());
-                    SatelliteData[6] = item;
-                
-                    // Satellite 8  (index 24-31)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 8";
-                    item.PRN = Convert.ToInt32(modReadRegs[24].ToString() + modReadRegs[25].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[26].ToString() + modReadRegs[27].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[28].ToString() + modReadRegs[29].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[30].ToString() + modReadRegs[31].ToString());
-                    SatelliteData[7] = item;
-                }
-
-                // Read WAAS Sat Unit 3 - Satellites 9-12
-                modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2507, 32); });
-                if ((modReadRegs != null) && (modReadRegs.Count >= 32))
-                {
-                    // Satellite 9  (index 0-7)
-                    SatelliteItem item = new SatelliteItem();
-                    item.Label = "Satellite 9";
-                    item.PRN = Convert.ToInt32(modReadRegs[0].ToString() + modReadRegs[1].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[4].ToString() + modReadRegs[5].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[6].ToString() + modReadRegs[7].ToString());
-                    SatelliteData[8] = item;
-
-                    // Satellite 10  (index 8-15)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 10";
-                    item.PRN = Convert.ToInt32(modReadRegs[8].ToString() + modReadRegs[9].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[10].ToString() + modReadRegs[11].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[12].ToString() + modReadRegs[13].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[14].ToString() + modReadRegs[15].ToString());
-                    SatelliteData[9] = item;
-
-                    // Satellite 11  (index 16-23)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 11";
-                    item.PRN = Convert.ToInt32(modReadRegs[16].ToString() + modReadRegs[17].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[18].ToString() + modReadRegs[19].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[20].ToString() + modReadRegs[21].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[22].ToString() + modReadRegs[23].ToString());
-                    SatelliteData[10] = item;
-
-                    // Satellite 12  (index 24-31)
-                    item = new SatelliteItem();
-                    item.Label = "Satellite 12";
-                    item.PRN = Convert.ToInt32(modReadRegs[24].ToString() + modReadRegs[25].ToString());
-                    item.Elevation = Convert.ToInt32(modReadRegs[26].ToString() + modReadRegs[27].ToString());
-                    item.Azimuth = Convert.ToInt32(modReadRegs[28].ToString() + modReadRegs[29].ToString());
-                    item.Signal = Convert.ToInt32(modReadRegs[30].ToString() + modReadRegs[31].ToString());
-                    SatelliteData[11] = item;
-                }
+                // Set only after a successful position read.
+                MapEnabled = true;
             }
-            finally
+
+            // Clear memory
+            if (modReadRegs != null)
+                modReadRegs.Clear();
+
+            // Read GPS Status registers
+            modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2005, 4); });
+            // Fix codes: 1 shows "GPS", 2 shows "DGPS", and anything else, including 0, shows
+            // "Invalid".
+            if ((modReadRegs != null) && (modReadRegs.Count >= 4))
             {
-                // Cleared whether or not the pass completes, so a read that throws does not
-                // block every later read.
-                ReadSpinnerVisibility = Visibility.Hidden;
+                // First short is reserved/unused
 
-                _readInProg = false;
+                // Second short - GPS Status
+                if (modReadRegs[1] == 1) // GPS
+                    GPSFixText = "GPS";
+                else if (modReadRegs[1] == 2) // DGPS
+                    GPSFixText = "DGPS";
+                else // Invalid
+                    GPSFixText = "Invalid";
+
+                // Third and fourth shorts - # of Sats
+                Int32 sats = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
+                // The count is the decimal digits of the two registers joined, e.g. 0 and 7 give
+                // "07" → 7, and 1 and 2 give "12" → 12.
+                GPSNumSatellitesText = sats.ToString();
             }
+
+            // Clear memory
+            if (modReadRegs != null)
+                modReadRegs.Clear();
+
+            // Read PDOP/HDOP/VDOP registers
+            modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2129, 6); });
+            // Three two-register floats in order: PDOP, HDOP, VDOP. Each pair is passed higher
+            // index first, as with the position values.
+            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            {
+                // First two shorts - PDOP
+                float pdop = twoShortsToAFloat(modReadRegs[1], modReadRegs[0]);
+                GPSPDOPText = pdop.ToString();
+
+                // Second two shorts - HDOP
+                float hdop = twoShortsToAFloat(modReadRegs[3], modReadRegs[2]);
+                GPSHDOPText = hdop.ToString();
+
+                // Third two shorts - VDOP
+                float vdop = twoShortsToAFloat(modReadRegs[5], modReadRegs[4]);
+                GPSVDOPText = vdop.ToString();
+            }
+
+            // The entry is added even when the reads above failed, so it repeats the last shown
+            // text. Which value is logged follows the graph type selected at this moment.
+            DateTime dt = DateTime.Now;
+            switch ((GPSGraphTypesEnum)GraphTypeSelectedIndex)
+            {
+                case GPSGraphTypesEnum.LatLon:
+                    DataStrings.Add(new KeyValuePair<DateTime, string>(dt, GPSLatText + ", " + GPSLonText));
+                    break;
+                case GPSGraphTypesEnum.Altitude:
+                    DataStrings.Add(new KeyValuePair<DateTime, string>(dt, GPSAltitudeText));
+                    break;
+                case GPSGraphTypesEnum.NumSatellites:
+                    DataStrings.Add(new KeyValuePair<DateTime, string>(dt, GPSNumSatellitesText));
+                    break;
+            }
+
+            // Clear memory
+            if (modReadRegs != null)
+                modReadRegs.Clear();
+
+            // Read WAAS Sat Unit 1 - Satellites 1-4
+            modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2307, 32); });
+            // Each satellite takes eight registers: PRN, elevation, azimuth and signal, two
+            // registers each. Each pair is joined as decimal digits like the satellite count.
+            // Registers 2307, 2407 and 2507 each hold four satellites, giving the twelve rows.
+            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            {
+                // Satellite 1  (index 0-7)
+                SatelliteItem item = new SatelliteItem();
+                item.Label = "Satellite 1";
+                item.PRN = Convert.ToInt32(modReadRegs[0].ToString() + modReadRegs[1].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[4].ToString() + modReadRegs[5].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[6].ToString() + modReadRegs[7].ToString());
+                // Assigning a new item, rather than setting properties on the old one, is what
+                // refreshes the row in the view.
+                SatelliteData[0] = item;
+
+                // Satellite 2  (index 8-15)
+                item = new SatelliteItem();
+                item.Label = "Satellite 2";
+                item.PRN = Convert.ToInt32(modReadRegs[8].ToString() + modReadRegs[9].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[10].ToString() + modReadRegs[11].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[12].ToString() + modReadRegs[13].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[14].ToString() + modReadRegs[15].ToString());
+                SatelliteData[1] = item;
+
+                // Satellite 3  (index 16-23)
+                item = new SatelliteItem();
+                item.Label = "Satellite 3";
+                item.PRN = Convert.ToInt32(modReadRegs[16].ToString() + modReadRegs[17].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[18].ToString() + modReadRegs[19].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[20].ToString() + modReadRegs[21].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[22].ToString() + modReadRegs[23].ToString());
+                SatelliteData[2] = item;
+
+                // Satellite 4  (index 24-31)
+                item = new SatelliteItem();
+                item.Label = "Satellite 4";
+                item.PRN = Convert.ToInt32(modReadRegs[24].ToString() + modReadRegs[25].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[26].ToString() + modReadRegs[27].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[28].ToString() + modReadRegs[29].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[30].ToString() + modReadRegs[31].ToString());
+                SatelliteData[3] = item;
+            }
+
+            // Read WAAS Sat Unit 2 - Satellites 5-8
+            modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2407, 32); });
+            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            {
+                // Satellite 5  (index 0-7)
+                SatelliteItem item = new SatelliteItem();
+                item.Label = "Satellite 5";
+                item.PRN = Convert.ToInt32(modReadRegs[0].ToString() + modReadRegs[1].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[4].ToString() + modReadRegs[5].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[6].ToString() + modReadRegs[7].ToString());
+                SatelliteData[4] = item;
+
+                // Satellite 6  (index 8-15)
+                item = new SatelliteItem();
+                item.Label = "Satellite 6";
+                item.PRN = Convert.ToInt32(modReadRegs[8].ToString() + modReadRegs[9].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[10].ToString() + modReadRegs[11].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[12].ToString() + modReadRegs[13].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[14].ToString() + modReadRegs[15].ToString());
+                SatelliteData[5] = item;
+
+                // Satellite 7  (index 16-23)
+                item = new SatelliteItem();
+                item.Label = "Satellite 7";
+                item.PRN = Convert.ToInt32(modReadRegs[16].ToString() + modReadRegs[17].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[18].ToString() + modReadRegs[19].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[20].ToString() + modReadRegs[21].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[22].ToString() + modReadRegs[23].ToString());
+                SatelliteData[6] = item;
+                
+                // Satellite 8  (index 24-31)
+                item = new SatelliteItem();
+                item.Label = "Satellite 8";
+                item.PRN = Convert.ToInt32(modReadRegs[24].ToString() + modReadRegs[25].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[26].ToString() + modReadRegs[27].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[28].ToString() + modReadRegs[29].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[30].ToString() + modReadRegs[31].ToString());
+                SatelliteData[7] = item;
+            }
+
+            // Read WAAS Sat Unit 3 - Satellites 9-12
+            modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2507, 32); });
+            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            {
+                // Satellite 9  (index 0-7)
+                SatelliteItem item = new SatelliteItem();
+                item.Label = "Satellite 9";
+                item.PRN = Convert.ToInt32(modReadRegs[0].ToString() + modReadRegs[1].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[2].ToString() + modReadRegs[3].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[4].ToString() + modReadRegs[5].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[6].ToString() + modReadRegs[7].ToString());
+                SatelliteData[8] = item;
+
+                // Satellite 10  (index 8-15)
+                item = new SatelliteItem();
+                item.Label = "Satellite 10";
+                item.PRN = Convert.ToInt32(modReadRegs[8].ToString() + modReadRegs[9].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[10].ToString() + modReadRegs[11].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[12].ToString() + modReadRegs[13].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[14].ToString() + modReadRegs[15].ToString());
+                SatelliteData[9] = item;
+
+                // Satellite 11  (index 16-23)
+                item = new SatelliteItem();
+                item.Label = "Satellite 11";
+                item.PRN = Convert.ToInt32(modReadRegs[16].ToString() + modReadRegs[17].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[18].ToString() + modReadRegs[19].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[20].ToString() + modReadRegs[21].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[22].ToString() + modReadRegs[23].ToString());
+                SatelliteData[10] = item;
+
+                // Satellite 12  (index 24-31)
+                item = new SatelliteItem();
+                item.Label = "Satellite 12";
+                item.PRN = Convert.ToInt32(modReadRegs[24].ToString() + modReadRegs[25].ToString());
+                item.Elevation = Convert.ToInt32(modReadRegs[26].ToString() + modReadRegs[27].ToString());
+                item.Azimuth = Convert.ToInt32(modReadRegs[28].ToString() + modReadRegs[29].ToString());
+                item.Signal = Convert.ToInt32(modReadRegs[30].ToString() + modReadRegs[31].ToString());
+                SatelliteData[11] = item;
+            }
+
+            // Cleared only at the end of a pass that completes. The spinner and the in-progress
+            // flag both depend on reaching these lines.
+            ReadSpinnerVisibility = Visibility.Hidden;
+
+            _readInProg = false;
         }
 
         /// <summary>

@@ -504,9 +504,11 @@ namespace SensorConfigurationTool.ViewModels
                 }
                 else
                 {
-                    // The final status below unlocks the comms.
+                    // This path already calls UnlockComms, and the final status below calls it
+                    // again.
                     _appWatcher.TransactionBuffer.Add($"Device Info read: Failed to read Model Info.");
                     isError = true;
+                    UnlockComms($"Device Info read failed.", DisplayStatus.Error, true);
                 }
 
                 // This second block is read even when the model block failed. The firmware fields

@@ -673,7 +673,7 @@ namespace SensorConfigurationTool.ViewModels
 
                 var versionregisters = await Task.Run(() => ReadRemoteRegisters(4301, 10));
 
-                if (versionregisters != null && versionregisters.Count >= 10)
+                if (versionregisters != null && versionregisters.Count >= 2)
                 {
                     logFileLine.FiremwareVersion = Convert.ToInt32(((versionregisters[0] << 16) | versionregisters[1])).ToString() + " v" + versionregisters[2].ToString() + "." + versionregisters[3].ToString() + "." + versionregisters[4].ToString();
                     logFileLine.EepromVersion = Convert.ToInt32(((versionregisters[5] << 16) | versionregisters[6])).ToString() + " v" + versionregisters[7].ToString() + "." + versionregisters[8].ToString() + "." + versionregisters[9].ToString();

@@ -522,7 +522,7 @@ namespace SensorConfigurationTool.ViewModels
             List<ushort> receiveConfigList = await Task.Run(() => ReadRemoteRegisters(SensorConfig, 7));
             if (receiveConfigList != null)
             {
-                if (receiveConfigList.Count >= 7)
+                if (receiveConfigList.Count >= 1)
                 {
                     // The 16-bit value is split into bytes in machine order, and BitArray numbers
                     // the bits from the low bit of the first byte. On a little-endian host, bit 0
@@ -667,8 +667,7 @@ namespace SensorConfigurationTool.ViewModels
 
             // The blocks below must stay in this order. The mm/s values are computed from
             // RmsVelocity and PeakVelocity, which the spectral block sets first. The overall block
-            // then overwrites the labels and chart data that the spectral block set for the inch
-            // view.
+            // then overwrites the labels that the spectral block set for the inch view.
             await Task.WhenAll(dataTask, dataTask1, dataTask2);
 
             List<ushort> receiveSerialRevAndTemp = dataTask1.Result;
