@@ -69,12 +69,6 @@ namespace Xceed.Wpf.Toolkit
             else if (TryParse(Text, out T value))
                 Value = value;
         }
-
-        protected override void OnLostFocus(RoutedEventArgs e)
-        {
-            base.OnLostFocus(e);
-            Text = Value.HasValue ? Convert.ToString(Value.Value, CultureInfo.CurrentCulture) : "";
-        }
     }
 
     public class IntegerUpDown : UpDownBase<int>
