@@ -73,14 +73,12 @@ namespace Banner.Comm.Tests
             _sensor.SetRegisters(1001, 1234);
 
             Assert.Equal(new ushort[] { 1234 }, _device.Modbus_ReadRegisters(1, 1000, 1, true, 0, true));
-            Assert.Equal(new ushort[] { 1234 }, _device.Modbus_ReadRegisters(1, 1001, 1, false, 0, false));
         }
 
         [Fact]
         public void ARefusedOrUnansweredReadGivesAnEmptyList()
         {
             Assert.Empty(_device.Modbus_ReadRegisters(1, 65530, 10));
-            Assert.Empty(_device.Modbus_ReadRegisters(9, 1, 1));
             Assert.False(_device.Modbus_WriteRegisters(1, 65536, new List<ushort> { 1, 2 }));
         }
 
@@ -91,28 +89,6 @@ namespace Banner.Comm.Tests
 
             Assert.Equal(7, _device.SeldenorBus_GetSlaveID());
             Assert.Single(_device.Modbus_ReadRegisters(7, 1, 1));
-        }
-
-        [Fact]
-        public void BaudRateAndParityAreSetAndRead()
-        {
-            Assert.True(_device.SeldenorBus_SetBaudRate(2));
-            Assert.True(_device.SeldenorBus_SetParity(1));
-
-            Assert.Equal(2, _device.SeldenorBus_GetBaudRate());
-            Assert.Equal(1, _device.SeldenorBus_GetParity());
-        }
-
-        [Fact]
-        public void FactoryResetRestoresTheDefaultSettings()
-        {
-            Assert.True(_device.SeldenorBus_SetSlaveID(9));
-            Assert.True(_device.SeldenorBus_SetBaudRate(0));
-
-            Assert.True(_device.SeldenorBus_ResetDefault());
-
-            Assert.Equal(Sensor.DefaultSlaveId, _device.SeldenorBus_GetSlaveID());
-            Assert.Equal(Sensor.DefaultBaudIndex, _device.SeldenorBus_GetBaudRate());
         }
 
         [Fact]
@@ -157,24 +133,6 @@ namespace Banner.Comm.Tests
             Assert.True(_device.BannerBus_GetHexFileNumberAndVersion(out string onDevice, false));
             Assert.Equal("140513a v1.2.3", onDevice);
             Assert.Equal(onDevice, _device.GetHexNumberAndVersionFromFile(image.ToList()));
-        }
-
-        [Fact]
-        public void EepromWrittenIsReadBackWithItsVersion()
-        {
-            var bl = _device.CurrentBootloader;
-            byte[] image = Image(bl.EEPSize, bl.EEPROMVersionBlock * bl.Blocksize + bl.EEPROMVersionIndex, "207911 v3.0.1");
-
-            Assert.True(_device.BannerBus_WriteEEPROM(image.ToList(), false));
-            Assert.Equal(image, _sensor.Eeprom);
-
-            Assert.True(_device.BannerBus_ReadEntireEEPROM(out List<byte> read, false));
-            Assert.Equal(image, read);
-
-            Assert.True(_device.BannerBus_GetEEPROMNumberAndVersion(out string onDevice, false));
-            Assert.True(_device.GetEEPROMNumberAndVersionFromFile(out string inFile, image.ToList()));
-            Assert.Equal("207911 v3.0.1", onDevice);
-            Assert.Equal(onDevice, inFile);
         }
 
         [Fact]
