@@ -61,10 +61,10 @@ Public Class SanboxApp
     Private Sub btnSerializeToXml_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSerializeToXml.Click
 
         If tbNameOfXmlFile.Text = "" Then
-            ' Removes the last four characters, e.g. "C:\fw\app.hex" becomes "C:\fw\app", so
-            ' ".xml" can be added below. A name shorter than four characters throws. A typed name
-            ' is used as it is.
-            objIntelHex.XmlFilename = objIntelHex.XmlFilename.Substring(0, objIntelHex.XmlFilename.Length - 4)
+            ' Removes the file's extension, e.g. "C:\fw\app.hex" becomes "C:\fw\app", so ".xml"
+            ' can be added below; a name without one stays, so a second click gives the same name.
+            ' A typed name is used as it is.
+            objIntelHex.XmlFilename = Path.ChangeExtension(objIntelHex.XmlFilename, Nothing)
         End If
 
         objIntelHex.SerializeToXML(LocalTempPath + ".xml")
@@ -97,9 +97,9 @@ Public Class SanboxApp
 
     Private Sub btnBuildEepFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBuildEepFile.Click
         If tbNameOfHexFile.Text = "" Then
-            ' Same trimming as for XML: "C:\fw\app.hex" becomes "C:\fw\app" before ".hex" is
-            ' added.
-            objIntelHex.XmlFilename = objIntelHex.XmlFilename.Substring(0, objIntelHex.XmlFilename.Length - 4)
+            ' Same as for XML: the extension goes, "C:\fw\app.hex" becomes "C:\fw\app" before ".hex"
+            ' is added.
+            objIntelHex.XmlFilename = Path.ChangeExtension(objIntelHex.XmlFilename, Nothing)
         End If
 
         objIntelHex.BuildIntelHexStream(LocalTempPath + ".hex", 0UI, UInteger.MaxValue)
