@@ -5,7 +5,7 @@ Imports System.Xml
 
 <DataContract()> _
 Public Class IntelHex16
-    <DataMember()> Private memoryByteArray() As Byte
+    <DataMember()> Private memoryByteArray() As Byte = {}
     <DataMember()> Private iEepromSize As Integer = 0
     <DataMember()> Private bGenericDx80Eep As Boolean = False
     Private eClassException As Exception

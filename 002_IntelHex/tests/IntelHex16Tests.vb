@@ -69,6 +69,11 @@ Public Class IntelHex16Tests
     End Sub
 
     <Fact>
+    Public Sub BuildingBeforeAnyParseReportsAFailure()
+        Assert.False(New IntelHex16().BuildIntelHexStream(TempFile(".hex"), 0UI, UInteger.MaxValue))
+    End Sub
+
+    <Fact>
     Public Sub AnImageOver64KBuildsWithSegmentsAndParsesBack()
         Dim bytes As Byte() = Pattern(65536 * 2 + 40)
         Assert.Equal(bytes, BuildAndParseBack(bytes))
