@@ -316,7 +316,7 @@ namespace SensorConfigurationTool
       MultipleDiscretePNP = 26,
       /// <summary>
       /// Discrete inputs 5-8 do not continue the 1-8 sequence: NPN 5-8 use odd codes 27-33, and PNP
-      /// 5-8 use 40, 48, 50 and 52.
+      /// 5-8 the even codes 28-34 after them, as inputs 1-4 pair up.
       /// </summary>
       [System.ComponentModel.Description("NPN Input 5")]
       NPNIn5 = 27,
@@ -327,13 +327,13 @@ namespace SensorConfigurationTool
       [System.ComponentModel.Description("NPN Input 8")]
       NPNIn8 = 33,
       [System.ComponentModel.Description("PNP Input 5")]
-      PNPIn5 = 40,
+      PNPIn5 = 28,
       [System.ComponentModel.Description("PNP Input 6")]
-      PNPIn6 = 48,
+      PNPIn6 = 30,
       [System.ComponentModel.Description("PNP Input 7")]
-      PNPIn7 = 50,
+      PNPIn7 = 32,
       [System.ComponentModel.Description("PNP Input 8")]
-      PNPIn8 = 52,
+      PNPIn8 = 34,
       [System.ComponentModel.Description("SDI-12")]
       SDI12Comms = 59,
       [System.ComponentModel.Description("Thermistor input 1")]
@@ -359,10 +359,9 @@ namespace SensorConfigurationTool
       [System.ComponentModel.Description("R type thermocouple input 3")]
       ThermocoupleR3 = 70,
       [System.ComponentModel.Description("R type thermocouple input 4")]
-      ThermocoupleR4 = 71,
+      ThermocoupleR4 = 79,
       /// <summary>
-      /// This entry and ThermocoupleR4 have the same value. Converting that byte back to a name or
-      /// label gives only one of the two.
+      /// The 10 Ohm RTD inputs follow R type input 3. R type input 4 is 79, after J and K input 4.
       /// </summary>
       [System.ComponentModel.Description("10 Ohm RTD input 1")]
       RTD_10_OhmIn1 = 71,
@@ -405,9 +404,7 @@ namespace SensorConfigurationTool
       [System.ComponentModel.Description("Thermistor input 5")]
       ThermistorIn5 = 92,
       /// <summary>
-      /// From here on, codes are listed out of numeric order, and several match values already used
-      /// above (52, 48, 50). A by-value lookup from a device byte returns just one member for each
-      /// shared value.
+      /// From here on, codes are listed out of numeric order.
       /// </summary>
       [System.ComponentModel.Description("Battery voltage")]
       BatteryVoltage = 55,

@@ -231,8 +231,8 @@ namespace SensorConfigurationTool
             if (BaseVM.LockComms("Read EEPROM file from device.", progBarTicks: numPackets))
             {
                 // The lock is taken before the file name is checked. When the name still equals
-                // the Uninitialized placeholder, this branch is skipped, no UnlockComms call is
-                // made, and false is returned.
+                // the Uninitialized placeholder, the comms are unlocked with a failure and false is
+                // returned.
                 if (EEPROMFileFromDeviceName != Uninitialized)
                 {
                     try
@@ -279,6 +279,10 @@ namespace SensorConfigurationTool
                         BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read EEPROM file excetion: " + ex.Message.ToString());
                         BaseVM.UnlockComms("Read EEPROM file from device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                     }
+                }
+                else
+                {
+                    BaseVM.UnlockComms("Read EEPROM file from device failure.", BaseVM.DisplayStatus.Error, true);
                 }
             }
             return retVal;
@@ -447,7 +451,7 @@ namespace SensorConfigurationTool
             if (BaseVM.LockComms("Read Hex file from device.", progBarTicks: numPackets))
             {
                 // As in the EEPROM read, the lock is already held when the placeholder name is
-                // rejected, and nothing unlocks it on this path.
+                // rejected, so that path unlocks it with a failure.
                 if (HexFileFromDeviceName != Uninitialized)
                 {
                     try
@@ -484,6 +488,10 @@ namespace SensorConfigurationTool
                         BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read Hex file from device exception: " + ex.Message.ToString());
                         BaseVM.UnlockComms("Read Hex file from device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                     }
+                }
+                else
+                {
+                    BaseVM.UnlockComms("Read Hex file from device failure.", BaseVM.DisplayStatus.Error, true);
                 }
             }
             return retVal;

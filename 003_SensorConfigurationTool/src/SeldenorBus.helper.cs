@@ -324,7 +324,6 @@ namespace SensorConfigurationTool
                 {
                     msg.Append(b.ToString("x2"));
                 }
-                msg.Append(CalculateChecksum(_RXbinaryCommand).ToString("x2"));
                 return msg.ToString();
             }
             set
@@ -485,7 +484,7 @@ namespace SensorConfigurationTool
 
         public enum SeldenorBusBaudRate : byte { a9600 = 0x00, a19200 = 0x01, a38400 = 0x02 };
 
-        public enum SeldenorBusParity : byte { None = 0x00, Odd = 0x01, Even = 0x01 };
+        public enum SeldenorBusParity : byte { None = 0x00, Odd = 0x01, Even = 0x02 };
 
 
 

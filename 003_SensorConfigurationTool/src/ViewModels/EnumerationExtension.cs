@@ -69,7 +69,7 @@ namespace SensorConfigurationTool.ViewModels
                     throw new ArgumentException("Type must be an Enum.");
                 }
 
-                _enumType = value;
+                _enumType = enumType;
             }
         }
 

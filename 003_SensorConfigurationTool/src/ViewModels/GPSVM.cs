@@ -600,7 +600,7 @@ namespace SensorConfigurationTool.ViewModels
             // Each satellite takes eight registers: PRN, elevation, azimuth and signal, two
             // registers each. Each pair is joined as decimal digits like the satellite count.
             // Registers 2307, 2407 and 2507 each hold four satellites, giving the twelve rows.
-            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            if ((modReadRegs != null) && (modReadRegs.Count >= 32))
             {
                 // Satellite 1  (index 0-7)
                 SatelliteItem item = new SatelliteItem();
@@ -643,7 +643,7 @@ namespace SensorConfigurationTool.ViewModels
 
             // Read WAAS Sat Unit 2 - Satellites 5-8
             modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2407, 32); });
-            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            if ((modReadRegs != null) && (modReadRegs.Count >= 32))
             {
                 // Satellite 5  (index 0-7)
                 SatelliteItem item = new SatelliteItem();
@@ -684,7 +684,7 @@ namespace SensorConfigurationTool.ViewModels
 
             // Read WAAS Sat Unit 3 - Satellites 9-12
             modReadRegs = await Task.Run(() => { return ReadRemoteRegisters(2507, 32); });
-            if ((modReadRegs != null) && (modReadRegs.Count >= 6))
+            if ((modReadRegs != null) && (modReadRegs.Count >= 32))
             {
                 // Satellite 9  (index 0-7)
                 SatelliteItem item = new SatelliteItem();

@@ -179,7 +179,7 @@ namespace SensorConfigurationTool.ViewModels
 
             var registers = await Task.Run(() => ReadRemoteRegisters(1, 6));
 
-            if (registers != null && registers.Count >= 2)
+            if (registers != null && registers.Count >= 6)
             {
                 // Register layout: [0] is distance in millimetres, and [1] and [2] are signed
                 // temperatures in twentieths of a degree, so 500 gives 25.0. [5] is distance in

@@ -453,6 +453,7 @@ namespace SensorConfigurationTool.ViewModels
         /// </summary>
         private async void VibSetVibSampleRate()
         {
+            if (SampleRateVib == null) return;
             ReadVibDataSpinnerVisibility = Visibility.Visible;
             const int SampleRate = 1041;
             List<ushort> sampleRate = new List<ushort>();
@@ -495,6 +496,7 @@ namespace SensorConfigurationTool.ViewModels
         /// </summary>
         private async void VibSetTempSampleRate()
         {
+            if (SampleRateTemp == null) return;
             ReadTempDataSpinnerVisibility = Visibility.Visible;
             const int SampleRate = 1081;
             List<ushort> sampleRate = new List<ushort>();
@@ -522,7 +524,7 @@ namespace SensorConfigurationTool.ViewModels
             List<ushort> receiveConfigList = await Task.Run(() => ReadRemoteRegisters(SensorConfig, 7));
             if (receiveConfigList != null)
             {
-                if (receiveConfigList.Count >= 1)
+                if (receiveConfigList.Count >= 7)
                 {
                     // The 16-bit value is split into bytes in machine order, and BitArray numbers
                     // the bits from the low bit of the first byte. On a little-endian host, bit 0
