@@ -138,24 +138,20 @@ Public Class XMLToBootLoaders
         ' names the constructor looks up.
         Dim nm As XNamespace = XNamespace.Get("")
         Dim xmlDoc As XDocument
-        Dim elline As XElement
+        Dim elroot As XElement
         Dim elchip As XElement
-        Dim elinfo As XElement
-        Dim eltemp As XElement
         Dim elvalue As XElement
-        Dim elattr As XName
-        Dim elattr2 As XName
+        Dim chipsTag As XName
+        Dim chipTag As XName
 
-        elattr = nm.GetName("chips")
-        elattr2 = nm.GetName("chip")
+        chipsTag = nm.GetName("chips")
+        chipTag = nm.GetName("chip")
 
         xmlDoc = XDocument.Load(oldfile)
 
 
-        elchip = New XElement(elattr)
-
-        ' elline holds the "chips" root; elchip is reused below for each new chip.
-        elline = elchip
+        ' elroot holds the "chips" root; elchip is made anew below for each chip.
+        elroot = New XElement(chipsTag)
 
         Dim co As XComment = New XComment("    part_number Decimal PN of chip " & vbLf &
                 "                    name  String maker & name of chip" & vbLf &
@@ -178,115 +174,98 @@ Public Class XMLToBootLoaders
         ' tag names inside each chip differ.
         For Each element As XElement In xmlDoc.Elements.Elements
 
-            elchip = New XElement(elattr2)
+            elchip = New XElement(chipTag)
 
 
-            eltemp = elchip
             elvalue = New XElement(partnumber)
             ' Every matching old value is added as text. If the old tag is absent, the new element
             ' is empty, and loading the new file will record a parse exception.
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "part_number").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(chipname)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "name").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(firmwaresz)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "firmware_size").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(minfwaddress)
             ' Old tag names map to new ones: min_firmware becomes min_firmware_address, and the
             ' max and EEPROM address tags follow the same pattern.
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "min_firmware").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(maxfwaddress)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "max_firmware").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(eepsze)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "eeprom_size").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(min_eeaddr)
             elvalue.Add((From attr As XElement In element.Descendants()
                        Where attr.Name = "min_ee").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(max_eeaddr)
             elvalue.Add((From attr As XElement In element.Descendants()
                        Where attr.Name = "max_ee").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(hex_ver_block)
             ' The old rf_block_num and rf_block_index become the hex version block and index.
             elvalue.Add((From attr As XElement In element.Descendants()
                        Where attr.Name = "rf_block_num").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(hex_ver_index)
             elvalue.Add((From attr As XElement In element.Descendants()
                        Where attr.Name = "rf_block_index").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(ee_ver_block)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "ee_block_num").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(ee_ver_index)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "ee_block_index").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(blocksize)
             ' The old blck_size becomes blocksize.
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "blck_size").[Select](Function(attr) attr.Value))
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(hex_ver_format)
             ' The old layout has no format field, so both formats default to ascii. The enum is
             ' written by name, which the constructor parses back.
             elvalue.Add(VersionFormat.ascii)
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            eltemp = elchip
             elvalue = New XElement(ee_ver_format)
             elvalue.Add(VersionFormat.ascii)
-            eltemp.Add(elvalue)
+            elchip.Add(elvalue)
 
-            elinfo = elchip
-
-            elline.Add(elinfo)
+            elroot.Add(elchip)
 
 
         Next
         ' A fresh document is built so that the explanatory comment comes before the root element.
         xmlDoc = New XDocument
         xmlDoc.Add(co)
-        xmlDoc.Add(elline)
+        xmlDoc.Add(elroot)
         ' Save overwrites newfile. Unlike the constructor, this method lets load and save
         ' exceptions reach the caller.
         xmlDoc.Save(newfile)
