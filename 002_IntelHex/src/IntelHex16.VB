@@ -100,9 +100,9 @@ Public Class IntelHex16
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function ParseIntelHexStream(ByRef rIntelHexPath As String, ByVal blockSize As Integer, Optional ByVal rStartAddress As UInt32 = 0, Optional ByVal rStopAddress As UInt32 = &HFFFFFFFFUI) As Boolean
-        Dim files As New FileStream(rIntelHexPath, FileMode.Open, FileAccess.Read)
-        strFilename = files.Name
-        Return ParseIntelHexStream(files, blockSize, rStartAddress, rStopAddress)
+        Dim hexFile As New FileStream(rIntelHexPath, FileMode.Open, FileAccess.Read)
+        strFilename = hexFile.Name
+        Return ParseIntelHexStream(hexFile, blockSize, rStartAddress, rStopAddress)
     End Function
     ''' <summary>
     ''' This function is used by ParseIntelHexStream to fill the memory stream
@@ -186,10 +186,7 @@ Public Class IntelHex16
             ClassException = ex
             bResults = False
         End Try
-        If Not bResults Then
-            Return (False)
-        End If
-        Return (True)
+        Return bResults
     End Function
 
     Public Function BuildIntelHexStream(ByRef rHexFilename As String, Optional ByVal rStartAddress As UInt32 = 0, Optional ByVal rStopAddress As UInt32 = &HFFFFFFFFUI) As Boolean
@@ -198,19 +195,17 @@ Public Class IntelHex16
     End Function
 
     Private Function BuildFromByteArray(ByRef rHexFilename As String, Optional ByVal rStartAddress As UInt32 = 0, Optional ByVal rStopAddress As UInt32 = &HFFFFFFFFUI) As Boolean
-        Dim uiRS As UInt32 = 0
-        Dim uiAB As UInt32 = 0
-        Dim uiMLIL As UInt32 = 0
-        Dim TempRecord As String = ""
-        Dim HexAddress As String = ""
+        Dim uiRecordAddress As UInt32 = 0
+        Dim uiBlockStart As UInt32 = 0
+        Dim uiSegmentAddress As UInt32 = 0
+        Dim HexRecord As String = ""
         Dim uiDataStart As UInt32 = 0
         Dim iMemoryArrayLength As Integer = 0
-        Dim iDimension As Integer = 0
-        iMemoryArrayLength = memoryByteArray.GetLength(iDimension)
+        iMemoryArrayLength = memoryByteArray.GetLength(0)
         Dim hexStream As StreamWriter
         Dim fileStream As FileStream
         Dim iCharacterCounter As Integer
-        Dim iPartialAddress As Integer
+        Dim iPartialByteCount As Integer
         Dim iPartialRecordCounter As Integer
         Try
             If (File.Exists(rHexFilename)) Then
@@ -228,142 +223,137 @@ Public Class IntelHex16
             End If
             If iMemoryArrayLength > 65536 Then
                 '.. More than 64kb: the first segment starts at segment address 0000
-                HexAddress = "020000020000"
-                HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                HexAddress = ":" & HexAddress
-                hexStream.Write(HexAddress)
+                HexRecord = "020000020000"
+                HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                HexRecord = ":" & HexRecord
+                hexStream.Write(HexRecord)
                 hexStream.Write(Environment.NewLine)
-                HexAddress = ""
+                HexRecord = ""
 
                 For uiDataStart = 0 To 65535 Step 16
                     If (uiDataStart + 15) <= (iMemoryArrayLength - 1) Then
                         For iCharacterCounter = uiDataStart To uiDataStart + 15
-                            HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
+                            HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
                         Next
-                        HexAddress = "10" & Hex(uiRS).PadLeft(4, "0") & "00" & HexAddress
-                        HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                        HexAddress = ":" & HexAddress
-                        hexStream.Write(HexAddress)
+                        HexRecord = "10" & Hex(uiRecordAddress).PadLeft(4, "0") & "00" & HexRecord
+                        HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                        HexRecord = ":" & HexRecord
+                        hexStream.Write(HexRecord)
                         hexStream.Write(Environment.NewLine)
-                        HexAddress = ""
-                        uiRS = uiRS + 16
+                        HexRecord = ""
+                        uiRecordAddress = uiRecordAddress + 16
                     End If
                 Next
 
-                uiAB = uiDataStart
-                For uiAB = 65536 To iMemoryArrayLength - 1 Step 65536
-                    '.. uiMLIL = segment address of the next 64kb block
-                    uiMLIL = CUInt(uiRS / 16)
-                    HexAddress = "02000002" & Hex(uiMLIL).PadLeft(4, "0")
-                    HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                    HexAddress = ":" & HexAddress
-                    hexStream.Write(HexAddress)
+                For uiBlockStart = 65536 To iMemoryArrayLength - 1 Step 65536
+                    '.. uiSegmentAddress = segment address of the next 64kb block
+                    uiSegmentAddress = CUInt(uiRecordAddress / 16)
+                    HexRecord = "02000002" & Hex(uiSegmentAddress).PadLeft(4, "0")
+                    HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                    HexRecord = ":" & HexRecord
+                    hexStream.Write(HexRecord)
                     hexStream.Write(Environment.NewLine)
-                    HexAddress = ""
+                    HexRecord = ""
 
                     If (uiDataStart + 65535) <= (iMemoryArrayLength - 1) Then
                         '.. The whole block lies within the memory array
-                        For uiDataStart = uiAB To uiAB + 65535 Step 16
+                        For uiDataStart = uiBlockStart To uiBlockStart + 65535 Step 16
                             If (uiDataStart + 15) <= (iMemoryArrayLength - 1) Then
                                 For iCharacterCounter = uiDataStart To uiDataStart + 15
-                                    HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
+                                    HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
                                 Next
-                                TempRecord = Hex(uiRS)
-                                HexAddress = "10" & Right(TempRecord, 4) & "00" & HexAddress
-                                HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                                HexAddress = ":" & HexAddress
-                                hexStream.Write(HexAddress)
+                                HexRecord = "10" & Right(Hex(uiRecordAddress), 4) & "00" & HexRecord
+                                HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                                HexRecord = ":" & HexRecord
+                                hexStream.Write(HexRecord)
                                 hexStream.Write(Environment.NewLine)
-                                HexAddress = ""
-                                uiRS = uiRS + 16
+                                HexRecord = ""
+                                uiRecordAddress = uiRecordAddress + 16
                             Else
-                                iPartialAddress = 0
+                                iPartialByteCount = 0
                                 For iPartialRecordCounter = uiDataStart To iMemoryArrayLength - 1
-                                    HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iPartialRecordCounter)).PadLeft(2, "0")
-                                    iPartialAddress = iPartialAddress + 1
+                                    HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iPartialRecordCounter)).PadLeft(2, "0")
+                                    iPartialByteCount = iPartialByteCount + 1
                                 Next
-                                TempRecord = Hex(uiRS)
-                                HexAddress = Hex(iPartialAddress).PadLeft(2, "0") & Right(TempRecord, 4) & "00" & HexAddress
-                                HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                                HexAddress = ":" & HexAddress
-                                hexStream.Write(HexAddress)
+                                HexRecord = Hex(iPartialByteCount).PadLeft(2, "0") & Right(Hex(uiRecordAddress), 4) & "00" & HexRecord
+                                HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                                HexRecord = ":" & HexRecord
+                                hexStream.Write(HexRecord)
                                 hexStream.Write(Environment.NewLine)
-                                HexAddress = ""
+                                HexRecord = ""
                             End If
                         Next
                     Else
                         '.. The block ends with the memory array
-                        For uiDataStart = uiAB To iMemoryArrayLength - 1 Step 16
+                        For uiDataStart = uiBlockStart To iMemoryArrayLength - 1 Step 16
                             If (uiDataStart + 15) <= (iMemoryArrayLength - 1) Then
                                 For iCharacterCounter = uiDataStart To uiDataStart + 15
-                                    HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
+                                    HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
                                 Next
-                                TempRecord = Hex(uiRS)
-                                HexAddress = "10" & Right(TempRecord, 4) & "00" & HexAddress
-                                HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                                HexAddress = ":" & HexAddress
-                                hexStream.Write(HexAddress)
+                                HexRecord = "10" & Right(Hex(uiRecordAddress), 4) & "00" & HexRecord
+                                HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                                HexRecord = ":" & HexRecord
+                                hexStream.Write(HexRecord)
                                 hexStream.Write(Environment.NewLine)
-                                HexAddress = ""
-                                uiRS = uiRS + 16
+                                HexRecord = ""
+                                uiRecordAddress = uiRecordAddress + 16
                             Else
-                                iPartialAddress = 0
+                                iPartialByteCount = 0
                                 For iPartialRecordCounter = uiDataStart To iMemoryArrayLength - 1
-                                    HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iPartialRecordCounter)).PadLeft(2, "0")
-                                    iPartialAddress = iPartialAddress + 1
+                                    HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iPartialRecordCounter)).PadLeft(2, "0")
+                                    iPartialByteCount = iPartialByteCount + 1
                                 Next
-                                TempRecord = Hex(uiRS)
-                                HexAddress = Hex(iPartialAddress).PadLeft(2, "0") & Right(TempRecord, 4) & "00" & HexAddress
-                                HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                                HexAddress = ":" & HexAddress
-                                hexStream.Write(HexAddress)
+                                HexRecord = Hex(iPartialByteCount).PadLeft(2, "0") & Right(Hex(uiRecordAddress), 4) & "00" & HexRecord
+                                HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                                HexRecord = ":" & HexRecord
+                                hexStream.Write(HexRecord)
                                 hexStream.Write(Environment.NewLine)
-                                HexAddress = ""
+                                HexRecord = ""
                             End If
                         Next
                     End If
                 Next
             Else
                 '.. Up to 64kb: a single segment
-                uiMLIL = CUInt(uiRS / 16)
-                HexAddress = "02000002" & Hex(uiMLIL).PadLeft(4, "0")
-                HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                HexAddress = ":" & HexAddress
-                hexStream.Write(HexAddress)
+                uiSegmentAddress = CUInt(uiRecordAddress / 16)
+                HexRecord = "02000002" & Hex(uiSegmentAddress).PadLeft(4, "0")
+                HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                HexRecord = ":" & HexRecord
+                hexStream.Write(HexRecord)
                 hexStream.Write(Environment.NewLine)
-                HexAddress = ""
+                HexRecord = ""
 
                 For uiDataStart = 0 To iMemoryArrayLength - 1 Step 16
                     If (uiDataStart + 15) <= (iMemoryArrayLength - 1) Then
                         For iCharacterCounter = uiDataStart To uiDataStart + 15
-                            HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
+                            HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iCharacterCounter)).PadLeft(2, "0")
                         Next
-                        HexAddress = "10" & Hex(uiRS).PadLeft(4, "0") & "00" & HexAddress
-                        HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                        HexAddress = ":" & HexAddress
-                        hexStream.Write(HexAddress)
+                        HexRecord = "10" & Hex(uiRecordAddress).PadLeft(4, "0") & "00" & HexRecord
+                        HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                        HexRecord = ":" & HexRecord
+                        hexStream.Write(HexRecord)
                         hexStream.Write(Environment.NewLine)
-                        HexAddress = ""
-                        uiRS = uiRS + 16
+                        HexRecord = ""
+                        uiRecordAddress = uiRecordAddress + 16
                     Else
-                        iPartialAddress = 0
+                        iPartialByteCount = 0
                         For iPartialRecordCounter = uiDataStart To iMemoryArrayLength - 1
-                            HexAddress = HexAddress & Hex(memoryByteArray.GetValue(iPartialRecordCounter)).PadLeft(2, "0")
-                            iPartialAddress = iPartialAddress + 1
+                            HexRecord = HexRecord & Hex(memoryByteArray.GetValue(iPartialRecordCounter)).PadLeft(2, "0")
+                            iPartialByteCount = iPartialByteCount + 1
                         Next
-                        HexAddress = Hex(iPartialAddress).PadLeft(2, "0") & Hex(uiRS).PadLeft(4, "0") & "00" & HexAddress
-                        HexAddress = HexAddress & Hex(CalculateRecordChecksum(HexAddress)).PadLeft(2, "0")
-                        HexAddress = ":" & HexAddress
-                        hexStream.Write(HexAddress)
+                        HexRecord = Hex(iPartialByteCount).PadLeft(2, "0") & Hex(uiRecordAddress).PadLeft(4, "0") & "00" & HexRecord
+                        HexRecord = HexRecord & Hex(CalculateRecordChecksum(HexRecord)).PadLeft(2, "0")
+                        HexRecord = ":" & HexRecord
+                        hexStream.Write(HexRecord)
                         hexStream.Write(Environment.NewLine)
-                        HexAddress = ""
+                        HexRecord = ""
                     End If
                 Next
             End If
             ' End of file record
-            HexAddress = ":00000001FF"
-            hexStream.Write(HexAddress)
-            HexAddress = ""
+            HexRecord = ":00000001FF"
+            hexStream.Write(HexRecord)
+            HexRecord = ""
             hexStream.Close()
             hexStream.Dispose()
         Catch ex As Exception
@@ -436,15 +426,15 @@ Public Class IntelHex16
     Private Function CalculateRecordChecksum(ByVal rRecord As String) As Byte
         Dim byDataWord As Byte
         Dim ChkSum As UInt16 = 0
-        Dim IstlChkSum As UInt16
+        Dim TwosComplement As UInt16
         '.. Each byte is taken from two characters of the record
         For iByteCounter = 0 To rRecord.Length - 1
             byDataWord = Convert.ToByte(rRecord(iByteCounter) + rRecord(iByteCounter + 1), 16)
             ChkSum = ChkSum + byDataWord
             iByteCounter = iByteCounter + 1
         Next
-        IstlChkSum = ((&HFF - ChkSum) And &HFF) + 1
-        Return (IstlChkSum And &HFF)
+        TwosComplement = ((&HFF - ChkSum) And &HFF) + 1
+        Return (TwosComplement And &HFF)
     End Function
     ''' <summary>
     ''' This method will serialize all the IntelHexData and save it to XML file.
@@ -470,7 +460,6 @@ Public Class IntelHex16
     ''' <returns>An instance of the IntelHexData class.</returns>
     ''' <remarks></remarks>
     Public Shared Function DeserializeFromXML(ByVal rFilename As String) As IntelHex16
-        Dim settings As New XmlReaderSettings()
         Dim reader As XmlReader = XmlReader.Create(rFilename)
         Dim ihFromFileInstance As IntelHex16 = Nothing
 
