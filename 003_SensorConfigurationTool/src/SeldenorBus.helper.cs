@@ -536,12 +536,12 @@ namespace SensorConfigurationTool
                 // to Repeat.
                 switch (tx[0])
                 {
-                    case 3: //write
+                    case (byte)Command.WriteConfig: //write
 
                         bool success = true;
                         // Data code 255 is the reset code. A reset reply is judged by its data
                         // bytes rather than by echoing the request.
-                        if (tx[1] == 255)  // if the direct command is to reset (255)
+                        if (tx[1] == GBReset)  // if the direct command is to reset (255)
                         {
                             // the desired response is "the command received" (2) 
                             // Or "complete" + "successful" (1 + 1)
@@ -570,7 +570,7 @@ namespace SensorConfigurationTool
 
                     // A read reply carries new data, so it cannot be compared with the request.
                     // Any well-formed read reply is accepted.
-                    case 4:// read
+                    case (byte)Command.ReadConfig:// read
                         // a read returns data, so proceed with what we were planning to do anyway
                         ca = ConnectionAction.Proceed;
                         break;
