@@ -659,9 +659,7 @@ namespace SensorConfigurationTool.ViewModels
             ParityOptions = new List<Parity> { Parity.None, Parity.Odd, Parity.Even };
             _statusTextUpdateTimer = new DispatcherTimer();
             _statusTextUpdateTimer.IsEnabled = false;
-            TimeSpan span = new TimeSpan();
-            span = new TimeSpan(0, 0, 1);
-            _statusTextUpdateTimer.Interval = span;
+            _statusTextUpdateTimer.Interval = new TimeSpan(0, 0, 1);
             _statusTextUpdateTimer.Tick += _statusTextUpdateTimer_Tick;
             // Every 50 ms it re-raises ProgBarValue so the bar follows the device's operation
             // count. It runs only while MaxProgBarValue holds a tick count.
@@ -710,7 +708,7 @@ namespace SensorConfigurationTool.ViewModels
             // An async void method, so callers cannot await it, and an exception thrown after an
             // await is raised on the dispatcher.
             _mainDevice.Connection = Comms.ConnectionType.FromDXM;
-            bool? done = false;//Holder for status.
+            bool done = false;//Holder for status.
             string connectMessage = "Failed to Connect";//Holder for status
             // These are written to the device directly, not through CommsTimeout and CommsRetry,
             // and they stay in effect after this method returns.
@@ -759,10 +757,10 @@ namespace SensorConfigurationTool.ViewModels
                     // read was skipped or the model is not in the dictionary.
                     done = true;
                 }
-                _mainDevice.Connected = (bool)done;
-                if ((bool)done)
+                _mainDevice.Connected = done;
+                if (done)
                 {
-                    OtherConnectionText = $"via DXM Tool";
+                    OtherConnectionText = "via DXM Tool";
                     ConnectMenuEnabled = false;
                     UnlockComms("Connected to device.", DisplayStatus.Success, true);
                 }
@@ -773,7 +771,7 @@ namespace SensorConfigurationTool.ViewModels
             }
             // If the first lock was refused, done is still false and the device is marked
             // disconnected.
-            _mainDevice.Connected = (bool)done;
+            _mainDevice.Connected = done;
             // The menu is enabled again whatever the outcome.
             ConnectMenuEnabled = true;
         }
@@ -829,7 +827,7 @@ namespace SensorConfigurationTool.ViewModels
                         {
                             if (LockComms("Connect - Connect to " + MainDevice.CommPort))
                             {
-                                _mainDevice.CommPort = (String)port;
+                                _mainDevice.CommPort = port;
                                 _mainDevice.BaudRate = tryBaud;
                                 _mainDevice.Parity = tryParity;
                                 _mainDevice.SingleWire = trySwConst;
@@ -862,9 +860,8 @@ namespace SensorConfigurationTool.ViewModels
 
                                             if (readModel.Count > 0) //if read was successful
                                             {
-                                                Int32 modelNum = 0;
                                                 // The high word comes first, as in ConnectBypass.
-                                                modelNum = Convert.ToInt32((readModel[0] << 16) | readModel[1]); //combine the 32 bit portion into a 32 bit.
+                                                Int32 modelNum = Convert.ToInt32((readModel[0] << 16) | readModel[1]); //combine the 32 bit portion into a 32 bit.
 
                                                 if (modelNum != 0 && _deviceNamesByModelNum.ContainsKey(modelNum)) //if the name is in the dictionary
                                                 {
@@ -911,10 +908,10 @@ namespace SensorConfigurationTool.ViewModels
                                 {
                                     if (LockComms("Connect - Connect to " + MainDevice.CommPort))
                                     {
-                                        _mainDevice.CommPort = (string)port;
-                                        _mainDevice.BaudRate = (Int32)tryBaud;
-                                        _mainDevice.Parity = (Parity)tryParity;
-                                        _mainDevice.SingleWire = (bool)trySwConst;
+                                        _mainDevice.CommPort = port;
+                                        _mainDevice.BaudRate = tryBaud;
+                                        _mainDevice.Parity = tryParity;
+                                        _mainDevice.SingleWire = trySwConst;
                                         _mainDevice.TimeOut = CommsTimeout;
                                         _mainDevice.Retries = 1;
                                         // This writes the static SlaveID, so after the scan it
@@ -931,8 +928,7 @@ namespace SensorConfigurationTool.ViewModels
 
                                                 if (readModel.Count > 0) //if read was successful
                                                 {
-                                                    Int32 modelNum = 0;
-                                                    modelNum = Convert.ToInt32((readModel[0] << 16) | readModel[1]); //combine the 32 bit portion into a 32 bit.
+                                                    Int32 modelNum = Convert.ToInt32((readModel[0] << 16) | readModel[1]); //combine the 32 bit portion into a 32 bit.
 
                                                     if (modelNum != 0 && _deviceNamesByModelNum.ContainsKey(modelNum)) //if the name is in the dictionary
                                                     {

@@ -281,8 +281,8 @@ namespace SensorConfigurationTool.ViewModels
             SlaveIDSpinnerVisibility = Visibility.Visible;
             // Takes a copy of the value before the worker starts, so edits made during the write
             // do not change what gets sent.
-            int tempSLID = SettingsUpdateSlaveID;
-            await Task.Run(() => SetSlaveID(tempSLID));
+            int newSlaveID = SettingsUpdateSlaveID;
+            await Task.Run(() => SetSlaveID(newSlaveID));
             // Reads the ID back after writing so the field shows what the device actually holds.
             // This read goes through GetSlaveID, which is a separate call from SetSlaveID.
             int slaveID = await Task.Run(() => GetSlaveID());
@@ -310,7 +310,7 @@ namespace SensorConfigurationTool.ViewModels
         private async void SetSettingsBaud()
         {
             BaudParitySpinnerVisibility = Visibility.Visible;
-            // Copies the value before the worker starts, for the same reason as tempSLID.
+            // Copies the value before the worker starts, for the same reason as newSlaveID.
             int baud = BaudSelectedIndex;
             await Task.Run(() => SetBaudRate(baud));
             BaudParitySpinnerVisibility = Visibility.Hidden;
@@ -368,7 +368,7 @@ namespace SensorConfigurationTool.ViewModels
         public void GetModbusConnection()
         {
             ModbusSpinnerVisibility = Visibility.Visible;
-            if (LockComms(string.Format("Read Connection Settings."), false, 0))
+            if (LockComms("Read Connection Settings.", false, 0))
             {
                 // Reads three registers starting at 6101: baud index, parity index and slave ID,
                 // in that order. SetModbusConnection writes the same three values back in the same
@@ -392,7 +392,7 @@ namespace SensorConfigurationTool.ViewModels
                     }
                     else
                     {
-                        _appWatcher.TransactionBuffer.Add($"Connection Settings read: Invalid Baud Rate.");
+                        _appWatcher.TransactionBuffer.Add("Connection Settings read: Invalid Baud Rate.");
                         isError = true;
                     }
 
@@ -402,7 +402,7 @@ namespace SensorConfigurationTool.ViewModels
                     }
                     else
                     {
-                        _appWatcher.TransactionBuffer.Add($"Connection Settings read: Invalid Parity.");
+                        _appWatcher.TransactionBuffer.Add("Connection Settings read: Invalid Parity.");
                         isError = true;
                     }
 
@@ -414,7 +414,7 @@ namespace SensorConfigurationTool.ViewModels
                     }
                     else
                     {
-                        _appWatcher.TransactionBuffer.Add($"Connection Settings read: Invalid Modbus Slave ID.");
+                        _appWatcher.TransactionBuffer.Add("Connection Settings read: Invalid Modbus Slave ID.");
                         isError = true;
                     }
 
@@ -423,16 +423,16 @@ namespace SensorConfigurationTool.ViewModels
                     // field failed.
                     if (isError)
                     {
-                        UnlockComms($"Connection Settings read returned invalid value(s).", DisplayStatus.Error, true);
+                        UnlockComms("Connection Settings read returned invalid value(s).", DisplayStatus.Error, true);
                     }
                     else
                     {
-                        UnlockComms($"Connection Settings read succeeded.", DisplayStatus.Success, true);
+                        UnlockComms("Connection Settings read succeeded.", DisplayStatus.Success, true);
                     }
                 }
                 else
                 {
-                    UnlockComms($"Connection Settings read failed.", DisplayStatus.Error, true);
+                    UnlockComms("Connection Settings read failed.", DisplayStatus.Error, true);
                 }
 
             }
@@ -446,7 +446,7 @@ namespace SensorConfigurationTool.ViewModels
         private void SetModbusConnection()
         {
             ModbusSpinnerVisibility = Visibility.Visible;
-            if (LockComms(string.Format("Write Connection Settings."), false, 0))
+            if (LockComms("Write Connection Settings.", false, 0))
             {
                 var buffer = new List<ushort>();
                 buffer.Add(ModbusBaudRateIndex);
@@ -456,11 +456,11 @@ namespace SensorConfigurationTool.ViewModels
 
                 if (_mainDevice.Modbus_WriteRegisters(SlaveID, 6101, buffer))
                 {
-                    UnlockComms($"Connection Settings write succeeded.", DisplayStatus.Success, true);
+                    UnlockComms("Connection Settings write succeeded.", DisplayStatus.Success, true);
                 }
                 else
                 {
-                    UnlockComms($"Connection Settings write failed.", DisplayStatus.Error, true);
+                    UnlockComms("Connection Settings write failed.", DisplayStatus.Error, true);
                 }
             }
             ModbusSpinnerVisibility = Visibility.Hidden;
@@ -470,7 +470,7 @@ namespace SensorConfigurationTool.ViewModels
         private void GetModbusDeviceInfo()
         {
             ModbusDeviceInfoSpinnerVisibility = Visibility.Visible;
-            if (LockComms(string.Format("Read Device Info."), false, 0))
+            if (LockComms("Read Device Info.", false, 0))
             {
                 bool isError = false;
                 var buffer = _mainDevice.Modbus_ReadRegisters(SlaveID, 3000, 19, false, 0, false);
@@ -506,9 +506,9 @@ namespace SensorConfigurationTool.ViewModels
                 {
                     // This path already calls UnlockComms, and the final status below calls it
                     // again.
-                    _appWatcher.TransactionBuffer.Add($"Device Info read: Failed to read Model Info.");
+                    _appWatcher.TransactionBuffer.Add("Device Info read: Failed to read Model Info.");
                     isError = true;
-                    UnlockComms($"Device Info read failed.", DisplayStatus.Error, true);
+                    UnlockComms("Device Info read failed.", DisplayStatus.Error, true);
                 }
 
                 // This second block is read even when the model block failed. The firmware fields
@@ -527,17 +527,17 @@ namespace SensorConfigurationTool.ViewModels
                 }
                 else
                 {
-                    _appWatcher.TransactionBuffer.Add($"Device Info read: Failed to read Firmware Info.");
+                    _appWatcher.TransactionBuffer.Add("Device Info read: Failed to read Firmware Info.");
                     isError = true;
                 }
 
                 if (isError)
                 {
-                    UnlockComms($"Device Info read returned invalid value(s).", DisplayStatus.Error, true);
+                    UnlockComms("Device Info read returned invalid value(s).", DisplayStatus.Error, true);
                 }
                 else
                 {
-                    UnlockComms($"Device Info read succeeded.", DisplayStatus.Success, true);
+                    UnlockComms("Device Info read succeeded.", DisplayStatus.Success, true);
                 }
             }
             ModbusDeviceInfoSpinnerVisibility = Visibility.Hidden;
