@@ -129,7 +129,7 @@ namespace SensorConfigurationTool.ViewModels
             }
         }
 
-        private string _gpsAltituteText;
+        private string _gpsAltitudeText;
         /// <summary>
         /// GPS Altitude property.
         /// </summary>
@@ -137,11 +137,11 @@ namespace SensorConfigurationTool.ViewModels
         {
             get
             {
-                return _gpsAltituteText;
+                return _gpsAltitudeText;
             }
             set
             {
-                _gpsAltituteText = value;
+                _gpsAltitudeText = value;
                 NotifyPropertyChanged("GPSAltitudeText");
             }
         }
@@ -265,7 +265,7 @@ namespace SensorConfigurationTool.ViewModels
             }
         }
 
-        public GPSVM() : base()
+        public GPSVM()
         {
             SensorDescription = "GPS";
             
@@ -401,8 +401,7 @@ namespace SensorConfigurationTool.ViewModels
             mainMap = mainMapRef;
             // PollingRate is taken as whole seconds, e.g. 5 gives a 5 s interval. A rate of 0
             // gives a zero interval.
-            TimeSpan pr = new TimeSpan(0, 0, PollingRate);
-            _pollingTimer.Interval = pr;
+            _pollingTimer.Interval = new TimeSpan(0, 0, PollingRate);
             // Subscribed here and unsubscribed in StopPolling, so each start/stop pair leaves
             // exactly one handler attached. Starting twice without a stop would attach it twice.
             _pollingTimer.Tick += _pollingTimer_Tick;
@@ -750,25 +749,24 @@ namespace SensorConfigurationTool.ViewModels
         private void DataStringsOpenInNotepad()
         {
             // Build string list
-            string sb = string.Empty;
+            string text = string.Empty;
             foreach (KeyValuePair<DateTime, string> kvp in DataStrings)
             {
                 // KeyValuePair prints as "[key, value]". Trimming the brackets gives one
                 // "timestamp, value" line per entry. An empty log writes a file holding only a
                 // blank line.
-                sb += kvp.ToString().Trim('[').Trim(']') + Environment.NewLine;
+                text += kvp.ToString().Trim('[').Trim(']') + Environment.NewLine;
             }
 
             // Write out temporary file
-            string path = string.Empty;
             // A GUID name gives each export its own file in the temp folder, so repeated opens
             // never append to an earlier export.
-            path = Path.GetTempPath() + Guid.NewGuid().ToString() + ".txt";
+            string path = Path.GetTempPath() + Guid.NewGuid().ToString() + ".txt";
 
             // The writer is closed before Notepad starts, so the text is fully written by the time
             // the file is opened.
             var myfile = File.AppendText(path);
-            myfile.WriteLine(sb);
+            myfile.WriteLine(text);
             myfile.Flush();
             myfile.Close();
 

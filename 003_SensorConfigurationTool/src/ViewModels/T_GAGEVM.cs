@@ -647,12 +647,12 @@ namespace SensorConfigurationTool.ViewModels
 
             ReadButtonText = "Read";
 
-            TempViewLoadedCommand = new ActionCommand(new Action<object>(TempViewLoaded));
+            TempViewLoadedCommand = new ActionCommand(TempViewLoaded);
             // ClearData and GraphTypeChanged override the base class, so the base class's commands
             // and selection changes reach the T-GAGE series.
-            ClearDataCommand = new ActionCommand(new Action(ClearData));
-            ReadTempEnabledChangedCommand = new ActionCommand(new Action(ReadTempEnabledChanged));
-            ReadTempCommand = new ActionCommand(new Action(ReadTemp));
+            ClearDataCommand = new ActionCommand(ClearData);
+            ReadTempEnabledChangedCommand = new ActionCommand(ReadTempEnabledChanged);
+            ReadTempCommand = new ActionCommand(ReadTemp);
 
             // The spinner starts hidden, because no read is in progress when the view model is
             // created.
@@ -687,8 +687,7 @@ namespace SensorConfigurationTool.ViewModels
 
             // PollingRate is taken as whole seconds. For example, a rate of 5 gives a five-second
             // interval.
-            TimeSpan span = new TimeSpan(0, 0, PollingRate);
-            _pollingTimer.Interval = span;
+            _pollingTimer.Interval = new TimeSpan(0, 0, PollingRate);
             _pollingTimer.Tick += _pollingTimer_Tick;
 
             ReadButtonText = "Stop Polling";
@@ -865,8 +864,6 @@ namespace SensorConfigurationTool.ViewModels
                     }
                     break;
             }
-
-            return;
         }
 
         /// <summary>

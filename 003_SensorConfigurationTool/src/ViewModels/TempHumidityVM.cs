@@ -250,8 +250,7 @@ namespace SensorConfigurationTool.ViewModels
         private void BeginPolling()
         {
             ReadLogic();
-            TimeSpan interval = new TimeSpan(0, 0, PollingRate);
-            _pollingTimer.Interval = interval;
+            _pollingTimer.Interval = new TimeSpan(0, 0, PollingRate);
             _pollingTimer.Tick += _pollingTimer_Tick;
             ReadButtonText = "Stop Polling";
             _pollingTimer.IsEnabled = true;
@@ -282,24 +281,24 @@ namespace SensorConfigurationTool.ViewModels
                 Humidity = inputRegisters[3] / 100.0;
 
                 // All three series share one timestamp so their points line up on the time axis.
-                DateTime plotDelta = DateTime.Now;
+                DateTime readTime = DateTime.Now;
 
-                CelsiusData.Add(new SeriesPoint(plotDelta, TemperatureC));
-                FahrenheitData.Add(new SeriesPoint(plotDelta, TemperatureF));
-                HumidityData.Add(new SeriesPoint(plotDelta, Humidity));
+                CelsiusData.Add(new SeriesPoint(readTime, TemperatureC));
+                FahrenheitData.Add(new SeriesPoint(readTime, TemperatureF));
+                HumidityData.Add(new SeriesPoint(readTime, Humidity));
 
                 // Only the series for the selected graph type goes into DataPoints1, the
                 // collection the chart plots.
                 switch ((TempHumidityGraphTypesEnum)GraphTypeSelectedIndex)
                 {
                     case TempHumidityGraphTypesEnum.TempC:
-                        DataPoints1.Add(new KeyValuePair<DateTime, double>(plotDelta, TemperatureC));
+                        DataPoints1.Add(new KeyValuePair<DateTime, double>(readTime, TemperatureC));
                         break;
                     case TempHumidityGraphTypesEnum.TempF:
-                        DataPoints1.Add(new KeyValuePair<DateTime, double>(plotDelta, TemperatureF));
+                        DataPoints1.Add(new KeyValuePair<DateTime, double>(readTime, TemperatureF));
                         break;
                     case TempHumidityGraphTypesEnum.Humidity:
-                        DataPoints1.Add(new KeyValuePair<DateTime, double>(plotDelta, Humidity));
+                        DataPoints1.Add(new KeyValuePair<DateTime, double>(readTime, Humidity));
                         break;
                 }
 
@@ -675,7 +674,7 @@ namespace SensorConfigurationTool.ViewModels
 
                 if (versionregisters != null && versionregisters.Count >= 2)
                 {
-                    logFileLine.FiremwareVersion = Convert.ToInt32(((versionregisters[0] << 16) | versionregisters[1])).ToString() + " v" + versionregisters[2].ToString() + "." + versionregisters[3].ToString() + "." + versionregisters[4].ToString();
+                    logFileLine.FirmwareVersion = Convert.ToInt32(((versionregisters[0] << 16) | versionregisters[1])).ToString() + " v" + versionregisters[2].ToString() + "." + versionregisters[3].ToString() + "." + versionregisters[4].ToString();
                     logFileLine.EepromVersion = Convert.ToInt32(((versionregisters[5] << 16) | versionregisters[6])).ToString() + " v" + versionregisters[7].ToString() + "." + versionregisters[8].ToString() + "." + versionregisters[9].ToString();
                 }
 

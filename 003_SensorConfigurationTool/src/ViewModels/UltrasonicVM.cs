@@ -163,8 +163,7 @@ namespace SensorConfigurationTool.ViewModels
         private void BeginPolling()
         {
             ReadLogic();
-            TimeSpan interval = new TimeSpan(0, 0, PollingRate);
-            _pollingTimer.Interval = interval;
+            _pollingTimer.Interval = new TimeSpan(0, 0, PollingRate);
             _pollingTimer.Tick += _pollingTimer_Tick;
             ReadButtonText = "Stop Polling";
             _pollingTimer.IsEnabled = true;
@@ -189,11 +188,11 @@ namespace SensorConfigurationTool.ViewModels
                 TemperatureF = (short)registers[2] / 20f;
                 DistanceIn = registers[5] / 100f;
 
-                DateTime plotDelta = DateTime.Now;
+                DateTime readTime = DateTime.Now;
 
-                DistanceData.Add(new SeriesPoint(plotDelta, DistanceMM));
+                DistanceData.Add(new SeriesPoint(readTime, DistanceMM));
                 // Only millimetres are charted; inches and temperatures are shown as values.
-                DataPoints1.Add(new KeyValuePair<DateTime, double>(plotDelta, DistanceMM));
+                DataPoints1.Add(new KeyValuePair<DateTime, double>(readTime, DistanceMM));
 
                 // The Y range only widens until ClearData, and values are rounded away from zero:
                 // 1500.4 gives 1501.

@@ -9,13 +9,12 @@ using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Input;
 using System.Windows.Threading;
-using static SensorConfigurationTool.ViewModels.BaseVM;
 
 namespace SensorConfigurationTool.ViewModels
 {
     public class VibrationVM : SensorVM
     {
-        private bool[] _configCheckboxesEnabled;
+        private bool[] _configOutputsChecked;
         private VibInputSelection[] _selectedInputTypes;
         private string _dataOneLabel;
         private string _dataTwoLabel;
@@ -24,7 +23,7 @@ namespace SensorConfigurationTool.ViewModels
         private Visibility _readVibDataSpinnerVisibility;
         private Visibility _getConfigSpinnerVisibility;
         private Visibility _setConfigSpinnerVisibility;
-        private bool _readTempEnablePolling;
+        private bool _readVibEnablePolling;
         private int _axisTypeSelectedIndex;
         private bool _dataOneChecked;
         private bool _dataTwoChecked;
@@ -47,8 +46,8 @@ namespace SensorConfigurationTool.ViewModels
 
         public bool[] ConfigOutputsChecked
         {
-            get { return _configCheckboxesEnabled; }
-            set { _configCheckboxesEnabled = value; NotifyPropertyChanged("ConfigOutputsChecked"); }
+            get { return _configOutputsChecked; }
+            set { _configOutputsChecked = value; NotifyPropertyChanged("ConfigOutputsChecked"); }
         }
 
         public VibInputSelection[] SelectedInputTypes
@@ -121,10 +120,10 @@ namespace SensorConfigurationTool.ViewModels
         /// </summary>
         public bool ReadVibEnablePolling
         {
-            get { return _readTempEnablePolling; }
+            get { return _readVibEnablePolling; }
             set
             {
-                _readTempEnablePolling = value;
+                _readVibEnablePolling = value;
                 NotifyPropertyChanged("ReadVibEnablePolling");
             }
         }
@@ -583,9 +582,9 @@ namespace SensorConfigurationTool.ViewModels
                 const int AxialConfig = 6202;
                 if (!String.IsNullOrEmpty(SelectedInputTypes[0].ToString()))
                 {
-                    List<ushort> configList2 = new List<ushort>();
-                    configList2.Add((ushort)SelectedInputTypes[0]);
-                    result = await Task.Run(() => WriteRemoteRegisters(AxialConfig, configList2));
+                    List<ushort> configList = new List<ushort>();
+                    configList.Add((ushort)SelectedInputTypes[0]);
+                    result = await Task.Run(() => WriteRemoteRegisters(AxialConfig, configList));
                 }
                 if (!String.IsNullOrEmpty(SelectedInputTypes[1].ToString()))
                 {
@@ -631,8 +630,7 @@ namespace SensorConfigurationTool.ViewModels
         {
             //Do one read before polling.
             ReadLogic();
-            var timeSpan = new TimeSpan(0, 0, PollingRate);
-            _pollingTimer.Interval = timeSpan;
+            _pollingTimer.Interval = new TimeSpan(0, 0, PollingRate);
             _pollingTimer.Tick += _pollingTimer_Tick;
             ReadButtonText = "Stop Polling";
             _pollingTimer.IsEnabled = true;
@@ -663,16 +661,16 @@ namespace SensorConfigurationTool.ViewModels
             const double VelocityDivider = 100;
             const double AccelDivider = 100;
 
-            var dataTask1 = Task.Run(() => ReadSerialRevAndTemp());
-            var dataTask = dataTask1.ContinueWith(task => ReadSpectralData());
-            var dataTask2 = dataTask.ContinueWith(task => ReadOverallData());
+            var temperatureTask = Task.Run(() => ReadSerialRevAndTemp());
+            var spectralTask = temperatureTask.ContinueWith(task => ReadSpectralData());
+            var overallTask = spectralTask.ContinueWith(task => ReadOverallData());
 
             // The blocks below must stay in this order. The mm/s values are computed from
             // RmsVelocity and PeakVelocity, which the spectral block sets first. The overall block
             // then overwrites the labels that the spectral block set for the inch view.
-            await Task.WhenAll(dataTask, dataTask1, dataTask2);
+            await Task.WhenAll(spectralTask, temperatureTask, overallTask);
 
-            List<ushort> receiveSerialRevAndTemp = dataTask1.Result;
+            List<ushort> receiveSerialRevAndTemp = temperatureTask.Result;
 
             if (receiveSerialRevAndTemp != null && receiveSerialRevAndTemp.Count >= 2)
             {
@@ -680,7 +678,7 @@ namespace SensorConfigurationTool.ViewModels
                 // so below-zero readings stay negative. Example: 65436 becomes -100, which is
                 // -1.00 C and 30.2 F. A raw value of 2550 gives 25.50 C and 77.9 F.
                 byte[] tempBytes = BitConverter.GetBytes(receiveSerialRevAndTemp[0]);
-                short tempShortValue = BitConverter.ToInt16(tempBytes.ToArray(), 0);
+                short tempShortValue = BitConverter.ToInt16(tempBytes, 0);
 
                 TemperatureC = (tempShortValue / 100d);
                 TemperatureF = ((TemperatureC * 1.8) + 32);
@@ -692,7 +690,7 @@ namespace SensorConfigurationTool.ViewModels
                     UpdateChartData(TemperatureF, clickTime);
             }
 
-            List<ushort> receiveSpectralData = dataTask.Result;
+            List<ushort> receiveSpectralData = spectralTask.Result;
 
             if (receiveSpectralData != null && receiveSpectralData.Count >= 10)
             {
@@ -707,7 +705,7 @@ namespace SensorConfigurationTool.ViewModels
                     UpdateChartData(RmsVelocity, PeakVelocity, clickTime);
             }
 
-            List<ushort> receiveLoResData = dataTask2.Result;
+            List<ushort> receiveLoResData = overallTask.Result;
             if (receiveLoResData != null && receiveLoResData.Count >= 10)
             {
                 PeakAcceleration = receiveLoResData[1] / AccelDivider;
@@ -760,14 +758,14 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value;
+                            var value = item.Value;
                             // The range is held as int, so fractional values are truncated.
                             // Example: 1.75 widens the max only to 1. Because min and max start at
                             // 0, the axis range always includes zero.
-                            if (valueInt < dataOneMin)
-                                dataOneMin = (int)valueInt;
-                            else if (valueInt > dataOneMax)
-                                dataOneMax = (int)valueInt;
+                            if (value < dataOneMin)
+                                dataOneMin = (int)value;
+                            else if (value > dataOneMax)
+                                dataOneMax = (int)value;
                         }
                     }
                     if (DataTwoChecked)
@@ -775,11 +773,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataTwo.Add(new SeriesPoint(DataPoints2.Last().DateTime, DataPoints2.Last().Value));
                         foreach (var item in ChartDataTwo)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataTwoMin)
-                                dataTwoMin = (int)valueInt;
-                            else if (valueInt > dataTwoMax)
-                                dataTwoMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataTwoMin)
+                                dataTwoMin = (int)value;
+                            else if (value > dataTwoMax)
+                                dataTwoMax = (int)value;
                         }
                     }
                     // The axis is recalculated only when at least one series is ticked. Otherwise
@@ -796,11 +794,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataOneMin)
-                                dataOneMin = (int)valueInt;
-                            else if (valueInt > dataOneMax)
-                                dataOneMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataOneMin)
+                                dataOneMin = (int)value;
+                            else if (value > dataOneMax)
+                                dataOneMax = (int)value;
                         }
                     }
                     if (DataTwoChecked)
@@ -808,11 +806,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataTwo.Add(new SeriesPoint(DataPoints2.Last().DateTime, DataPoints2.Last().Value));
                         foreach (var item in ChartDataTwo)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataTwoMin)
-                                dataTwoMin = (int)valueInt;
-                            else if (valueInt > dataTwoMax)
-                                dataTwoMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataTwoMin)
+                                dataTwoMin = (int)value;
+                            else if (value > dataTwoMax)
+                                dataTwoMax = (int)value;
                         }
                     }
                     if (DataOneChecked || DataTwoChecked)
@@ -827,11 +825,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataOneMin)
-                                dataOneMin = (int)valueInt;
-                            else if (valueInt > dataOneMax)
-                                dataOneMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataOneMin)
+                                dataOneMin = (int)value;
+                            else if (value > dataOneMax)
+                                dataOneMax = (int)value;
                         }
                     }
                     if (DataTwoChecked)
@@ -839,11 +837,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataTwo.Add(new SeriesPoint(DataPoints2.Last().DateTime, DataPoints2.Last().Value));
                         foreach (var item in ChartDataTwo)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataTwoMin)
-                                dataTwoMin = (int)valueInt;
-                            else if (valueInt > dataTwoMax)
-                                dataTwoMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataTwoMin)
+                                dataTwoMin = (int)value;
+                            else if (value > dataTwoMax)
+                                dataTwoMax = (int)value;
                         }
                     }
                     if (DataOneChecked || DataTwoChecked)
@@ -858,11 +856,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataOneMin)
-                                dataOneMin = (int)valueInt;
-                            else if (valueInt > dataOneMax)
-                                dataOneMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataOneMin)
+                                dataOneMin = (int)value;
+                            else if (value > dataOneMax)
+                                dataOneMax = (int)value;
                         }
                     }
                     // High-frequency RMS has one series, so only the first series' range is used.
@@ -875,11 +873,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataOneMin)
-                                dataOneMin = (int)valueInt;
-                            else if (valueInt > dataOneMax)
-                                dataOneMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataOneMin)
+                                dataOneMin = (int)value;
+                            else if (value > dataOneMax)
+                                dataOneMax = (int)value;
                         }
                         ChartMinValueY = dataOneMin;
                         ChartMaxValueY = dataOneMax;
@@ -890,11 +888,11 @@ namespace SensorConfigurationTool.ViewModels
                         ChartDataOne.Add(new SeriesPoint(DataPoints1.Last().DateTime, DataPoints1.Last().Value));
                         foreach (var item in ChartDataOne)
                         {
-                            var valueInt = item.Value;
-                            if (valueInt < dataOneMin)
-                                dataOneMin = (int)valueInt;
-                            else if (valueInt > dataOneMax)
-                                dataOneMax = (int)valueInt;
+                            var value = item.Value;
+                            if (value < dataOneMin)
+                                dataOneMin = (int)value;
+                            else if (value > dataOneMax)
+                                dataOneMax = (int)value;
                         }
                         ChartMinValueY = dataOneMin;
                         ChartMaxValueY = dataOneMax;
