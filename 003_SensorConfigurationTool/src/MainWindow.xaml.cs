@@ -64,7 +64,7 @@ namespace SensorConfigurationTool
             // The lock is requested with a progress count of zero, so a register access shows no
             // progress steps. If the lock is refused, the caller gets an empty list rather than
             // null.
-            if (BaseVM.LockComms("Read remote register begin.", false, (int)0))
+            if (BaseVM.LockComms("Read remote register begin.", false, 0))
             {
                 List<UInt16> readList = BaseVM._mainDevice.Modbus_ReadRegisters(BaseVM.SlaveID, start, qty);
 
@@ -98,7 +98,7 @@ namespace SensorConfigurationTool
         /// <returns>True if success</returns>
         private bool WriteRemoteRegisterWrapper(UInt16 start, List<UInt16> values)
         {
-            if (BaseVM.LockComms("Write remote register begin.", false, (int)0))
+            if (BaseVM.LockComms("Write remote register begin.", false, 0))
             {
                 bool success = BaseVM._mainDevice.Modbus_WriteRegisters(BaseVM.SlaveID, start, values);
 
@@ -276,7 +276,7 @@ namespace SensorConfigurationTool
                     {
                         // Exception text goes into CommsBuffer, which holds the log that the "See
                         // Logs" status message points to.
-                        BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read EEPROM file excetion: " + ex.Message.ToString());
+                        BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read EEPROM file excetion: " + ex.Message);
                         BaseVM.UnlockComms("Read EEPROM file from device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                     }
                 }
@@ -331,7 +331,7 @@ namespace SensorConfigurationTool
                 }
                 catch (Exception ex)
                 {
-                    BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read EEPROM Version from file exception: " + ex.Message.ToString());
+                    BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read EEPROM Version from file exception: " + ex.Message);
                     BaseVM.UnlockComms("Read EEPROM file and version number failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                 }
             }
@@ -387,7 +387,7 @@ namespace SensorConfigurationTool
                         }
                         catch (Exception ex)
                         {
-                            BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message.ToString());
+                            BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message);
                             BaseVM.UnlockComms("Write EEPROM file to device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                         }
                     }
@@ -395,7 +395,7 @@ namespace SensorConfigurationTool
             }
             catch (Exception ex)
             {
-                BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message.ToString());
+                BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message);
                 BaseVM.UnlockComms("Write EEPROM file to device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
             }
 
@@ -485,7 +485,7 @@ namespace SensorConfigurationTool
                     }
                     catch (Exception ex)
                     {
-                        BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read Hex file from device exception: " + ex.Message.ToString());
+                        BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read Hex file from device exception: " + ex.Message);
                         BaseVM.UnlockComms("Read Hex file from device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                     }
                 }
@@ -531,7 +531,7 @@ namespace SensorConfigurationTool
                 }
                 catch (Exception ex)
                 {
-                    BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read Hex version number from file excetion: " + ex.Message.ToString());
+                    BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Read Hex version number from file excetion: " + ex.Message);
                     BaseVM.UnlockComms("Read Hex version number from file failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                 }
             }
@@ -568,10 +568,6 @@ namespace SensorConfigurationTool
                     {
                         try
                         {
-                            // This converts the whole image to a string on the UI thread before
-                            // sending. The result is not passed to the write call.
-                            string tmep = ByteArrayToString(savefile.ByteArray);
-
                             status = await Task.Run(() =>
                             {
                                 return BaseVM._mainDevice.BannerBus_WriteHex(sendList, Autoboot);
@@ -588,7 +584,7 @@ namespace SensorConfigurationTool
                         }
                         catch (Exception ex)
                         {
-                            BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message.ToString());
+                            BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message);
                             BaseVM.UnlockComms("Write Hex file to device failure. See Logs.", BaseVM.DisplayStatus.Error, true);
                         }
                     }
@@ -598,7 +594,7 @@ namespace SensorConfigurationTool
             {
                 // Unlike the EEPROM write, this outer handler only logs the exception and does not
                 // update the status bar.
-                BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message.ToString());
+                BaseVM._mainDevice.CommsBuffer.Add("Reprogram - Write EEPROM file to device exception: " + ex.Message);
             }
 
             return status;
