@@ -43,7 +43,6 @@ Public Class SanboxApp
     Private Sub btnParseHexFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnParseHexFile.Click
         Dim openFileDialog1 As New OpenFileDialog
         Dim objFileStream As System.IO.FileStream = Nothing
-        Dim bResult As Boolean = False
 
         openFileDialog1.Filter = "HEX Files|*.hex; *.eep"
         openFileDialog1.Title = "Select a HEX File"
@@ -54,7 +53,7 @@ Public Class SanboxApp
             objIntelHex.XmlFilename = openFileDialog1.FileName.ToString()
 
             objFileStream = CType(openFileDialog1.OpenFile, System.IO.FileStream)
-            bResult = objIntelHex.ParseIntelHexStream(objFileStream, 256, 0UI, UInteger.MaxValue)
+            objIntelHex.ParseIntelHexStream(objFileStream, 256, 0UI, UInteger.MaxValue)
         End If
     End Sub
 
