@@ -15,7 +15,7 @@ Public Class XMLToBootLoaders
     ''' written by OldFormatToNewFormat.
     ''' </summary>
     Private ReadOnly maxfwaddress As String = "max_firmware_adress"
-    Private ReadOnly eepsze As String = "eeprom_size"
+    Private ReadOnly eepsize As String = "eeprom_size"
     Private ReadOnly min_eeaddr As String = "min_ee_address"
     Private ReadOnly max_eeaddr As String = "max_ee_address"
     Private ReadOnly blocksize As String = "blocksize"
@@ -103,7 +103,7 @@ Public Class XMLToBootLoaders
                     ' Sizes and addresses are hexadecimal without a "0x" prefix, which HexNumber
                     ' rejects. For example "1FFF" becomes 8191.
                     bl.EEPSize = Int32.Parse((From attr As XElement In element.Descendants()
-                            Where attr.Name = eepsze).[Select](Function(attr) attr.Value).ToList()(0).ToString(), numstyles)
+                            Where attr.Name = eepsize).[Select](Function(attr) attr.Value).ToList()(0).ToString(), numstyles)
 
                     bl.MaxEEPAddress = Int32.Parse((From attr As XElement In element.Descendants()
                         Where attr.Name = max_eeaddr).[Select](Function(attr) attr.Value).ToList()(0).ToString(), numstyles)
@@ -206,7 +206,7 @@ Public Class XMLToBootLoaders
                         Where attr.Name = "max_firmware").[Select](Function(attr) attr.Value))
             elchip.Add(elvalue)
 
-            elvalue = New XElement(eepsze)
+            elvalue = New XElement(eepsize)
             elvalue.Add((From attr As XElement In element.Descendants()
                         Where attr.Name = "eeprom_size").[Select](Function(attr) attr.Value))
             elchip.Add(elvalue)
